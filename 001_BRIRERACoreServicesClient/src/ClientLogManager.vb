@@ -11,7 +11,7 @@ Imports BRIRERA.Core.Interfaces.Logging.LogDefs
 ''' </summary>
 ''' <remarks></remarks>
 Public Class ClientLogManager
-    Inherits Logging.LogManager
+    Inherits LogManager
     Public Shared sm_bInitClient As Boolean = False
     Protected m_oClientContext As ClientContext
 
@@ -89,9 +89,9 @@ Public Class ClientLogManager
             oEventLog.Source = "BRIRERA.NET ClientLogManager"
             ' FATAL, INFO and ERROR all go in as Error entries and WARN as Warning; any other
             ' level takes the default Information type.
-            If oLog.eLoglevel = eLogLevel.LOG_FATAL Or oLog.eLoglevel = eLogLevel.LOG_INFO Or oLog.eLoglevel = eLogLevel.LOG_ERROR Then
+            If oLog.eLoglevel = eLogLevel.eLOG_FATAL Or oLog.eLoglevel = eLogLevel.eLOG_INFO Or oLog.eLoglevel = eLogLevel.eLOG_ERROR Then
                 System.Diagnostics.EventLog.WriteEntry("BRIRERA.NET ClientLogManager", oLog.ToString, System.Diagnostics.EventLogEntryType.Error)
-            ElseIf oLog.eLoglevel = eLogLevel.LOG_WARN Then
+            ElseIf oLog.eLoglevel = eLogLevel.eLOG_WARNING Then
                 System.Diagnostics.EventLog.WriteEntry("BRIRERA.NET ClientLogManager", oLog.ToString, System.Diagnostics.EventLogEntryType.Warning)
             Else
                 System.Diagnostics.EventLog.WriteEntry("BRIRERA.NET ClientLogManager", oLog.ToString)

@@ -33,8 +33,8 @@ Public Class HTTPSender
             oHTTP.lgRequest.Timeout = CInt(System.Configuration.ConfigurationManager.AppSettings("HttpTimeout"))
 
             Dim sReq As String = oEnv.XML
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages)) Then
-                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages, "Request XML==>" & sReq & "<==", "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER)) Then
+                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER, "Request XML==>" & sReq & "<==", "", "")
             End If
             Dim oTimer As New BRIRERA.Core.Util.Timer()
             oTimer.StartTimer()
@@ -49,8 +49,8 @@ Public Class HTTPSender
             Dim oEnvRes As New BRIRERA.Core.XMLSchemaClasses.BRIRERAEnvelope.Envelope()
             Dim sResponse As String
             sResponse = oHTTP.GetResponseText()
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages)) Then
-                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages, "Response XML==>" & sResponse & "<==", "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER)) Then
+                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER, "Response XML==>" & sResponse & "<==", "", "")
             End If
 
             ' This exception, like any other failure here, is published by the Catch below and

@@ -36,7 +36,7 @@ Public Class AttachmentManagerBase
 
         For Each oEAtt As BRIRERA.Core.Interfaces.Envelope.IAttachment In oBRIRERAEnvelope.GetAttachments
             Dim AttachmentAsBinary() As Byte
-            AttachmentAsBinary = File.ReadAllBytes(oEAtt.filename.Trim)
+            AttachmentAsBinary = System.IO.File.ReadAllBytes(oEAtt.filename.Trim)
             Request.Attachments.Add(AttachmentAsBinary)
         Next
     End Function

@@ -89,10 +89,10 @@ Public Class MSMQSender
             oHandshake.Ack = New Ack
             With oHandshake.Ack.Details
                 .Description = "Request has been successfully queued for Async processing."
-                .Value = Value.One
+                .Value = Value.Succeeded
             End With
-            ' A successful queue yields an Ack with value One, and a failure below yields a
-            ' Nack with value Zero.
+            ' A successful queue yields an Ack with value Succeeded, and a failure below yields a
+            ' Nack with value Failed.
             oEnvRes = oEnv.CreateResponse
             oEnvRes.AddDocument(New BRIRERA.Core.XMLSchemaClasses.InlineDocument(oHandshake, False), False)
             Return oEnvRes
@@ -101,12 +101,12 @@ Public Class MSMQSender
             ' Failures are never thrown. They come back as a Nack response that carries the
             ' full exception text.
             Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(ex)
-            Logger.LogError(Interfaces.Logging.LogDefs.eLogLevel.Errors, ex.ToString(), "", "")
+            Logger.LogError(Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, ex.ToString(), "", "")
             Dim oHandshake As New Handshake
             oHandshake.Nack = New Nack
             With oHandshake.Nack.Details
                 .Description = "Failed to queue Request for Async processing. " & ex.ToString()
-                .Value = Value.Zero
+                .Value = Value.Failed
             End With
             oEnvRes = oEnv.CreateResponse
             oEnvRes.AddDocument(New BRIRERA.Core.XMLSchemaClasses.InlineDocument(oHandshake, False), False)

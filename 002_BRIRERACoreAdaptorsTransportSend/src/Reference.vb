@@ -281,8 +281,8 @@ Public Class BRIRERASoapXmlDocTransportWse3Sender
             oBRIRERAMsg.EnvelopeXML = oEnv.ToXMLDocument.DocumentElement
             'Send the attachments if any
             m_oAttMgr.SendAttachments(oBRIRERAMsg, oEnv, m_oContext)
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages)) Then
-                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages, "Request XML==>" & oEnv.XML & "<==", "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER)) Then
+                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER, "Request XML==>" & oEnv.XML & "<==", "", "")
             End If
 
             Dim oTimer As New BRIRERA.Core.Util.Timer()
@@ -298,8 +298,8 @@ Public Class BRIRERASoapXmlDocTransportWse3Sender
             ' If the reply or its EnvelopeXML is Nothing, this throws NullReferenceException,
             ' which the Catch below handles.
             sResponse = oResBRIRERAMsg.EnvelopeXML.OuterXml
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages)) Then
-                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.RequestMessages, "Response XML==>" & sResponse & "<==", "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER)) Then
+                BRIRERA.Core.Services.Logger.LogMsg(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_DATAXFER, "Response XML==>" & sResponse & "<==", "", "")
             End If
 
             If sResponse = "" Then
@@ -319,14 +319,14 @@ Public Class BRIRERASoapXmlDocTransportWse3Sender
             ' The error is published and logged together with the request and response XML,
             ' then rethrown.
             Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(ex)
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.Errors)) Then
-                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.Errors, ex.ToString(), "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR)) Then
+                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, ex.ToString(), "", "")
             End If
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.Errors)) Then
-                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.Errors, "Request XML==>" & oEnv.XML & "<==", "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR)) Then
+                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, "Request XML==>" & oEnv.XML & "<==", "", "")
             End If
-            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.Errors)) Then
-                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.Errors, "Response XML==>" & sResponse & "<==", "", "")
+            If (BRIRERA.Core.Services.Logger.ShouldLog(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR)) Then
+                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, "Response XML==>" & sResponse & "<==", "", "")
             End If
             ' Throw with no argument keeps the original stack trace.
             Throw

@@ -16,13 +16,13 @@ Public Class Logger
     ''' </summary>
     <Diagnostics.Conditional("DEBUG")> Public Shared Sub StartMethod()
 
-        ContextManager.getContextManager.GetExistingContext.Log(LogDefs.eLogLevel.LogMethods, "StartMethod")
+        ContextManager.getContextManager.GetExistingContext.Log(LogDefs.eLogLevel.eLOG_TRACE, "StartMethod")
 
     End Sub
 
     <Diagnostics.Conditional("DEBUG")> Public Shared Sub EndMethod()
 
-        ContextManager.getContextManager.GetExistingContext.Log(LogDefs.eLogLevel.LogMethods, "EndMethod")
+        ContextManager.getContextManager.GetExistingContext.Log(LogDefs.eLogLevel.eLOG_TRACE, "EndMethod")
 
     End Sub
 

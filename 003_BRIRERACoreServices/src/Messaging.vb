@@ -29,7 +29,7 @@ Public Class Messaging
         Try
 
             If Not System.Messaging.MessageQueue.Exists(sQPath) Then
-                Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "The queue " & sQPath & " does not exist!")
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "The queue " & sQPath & " does not exist!")
                 ' Leaving here returns Nothing, while receive errors below return an empty string.
                 Exit Function
             End If
@@ -57,17 +57,17 @@ Public Class Messaging
             Catch ex As MessageQueueException
 
                 ' Queue errors are only logged and not published to exception management.
-                Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
                 Return ""
             Catch ex2 As InvalidOperationException
 
-                Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "QueuePath=" & sQPath & " ." & ex2.ToString)
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex2.ToString)
                 Return ""
             End Try
 
         Catch ex As Exception
             ExceptionManager.Publish(ex)
-            Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
+            Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
             Return ""
         Finally
             ' Runs on every path; mqQ is Nothing when the queue did not exist.
@@ -84,7 +84,7 @@ Public Class Messaging
 
         Try
             If Not System.Messaging.MessageQueue.Exists(sQPath) Then
-                Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "The queue " & sQPath & " does not exist!")
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "The queue " & sQPath & " does not exist!")
                 Exit Function
             End If
 
@@ -113,17 +113,17 @@ Public Class Messaging
 
             Catch ex As MessageQueueException
 
-                Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
                 Return ""
             Catch ex2 As InvalidOperationException
 
-                Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "QueuePath=" & sQPath & " ." & ex2.ToString)
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex2.ToString)
                 Return ""
             End Try
 
         Catch ex As Exception
             ExceptionManager.Publish(ex)
-            Logger.LogError(LogDefs.eLogLevel.LogLevelERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
+            Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
             Return ""
         Finally
             If mqQ IsNot Nothing Then mqQ.Close()

@@ -159,9 +159,9 @@ Public Class Sender
         Me.PrepareRequestMessage(oEnv)
 
         Dim oEnvProcess As IProcessMsg = GetSendTransportAdaptor(oEnv.ToAddressType)
-        If Logger.ShouldLog(LogDefs.eLogLevel.eInfo) Then
+        If Logger.ShouldLog(LogDefs.eLogLevel.eLOG_INFO) Then
 
-            Logger.LogMsg(LogDefs.eLogLevel.eInfo, _
+            Logger.LogMsg(LogDefs.eLogLevel.eLOG_INFO, _
                           "Sending request to URL=:" & oEnv.ToAddress & _
                           ": using the :" & oEnv.ToAddressType & _
                           ": transport.", "", "")
@@ -188,23 +188,23 @@ Public Class Sender
         Me.PrepareRequestMessage(oEnv)
 
         Dim oEnvProcess As IProcessMsg = GetSendTransportAdaptor(oEnv.ToAddressType)
-        If Logger.ShouldLog(LogDefs.eLogLevel.eInfo) Then
+        If Logger.ShouldLog(LogDefs.eLogLevel.eLOG_INFO) Then
 
-            Logger.LogMsg(LogDefs.eLogLevel.eInfo, _
+            Logger.LogMsg(LogDefs.eLogLevel.eLOG_INFO, _
                           "Sending request to URL=:" & oEnv.ToAddress & _
                           ": using the :" & oEnv.ToAddressType & _
                           ": transport.", "", "")
 
         End If
-        If Logger.ShouldLog(LogDefs.eLogLevel.XML) Then
+        If Logger.ShouldLog(LogDefs.eLogLevel.eLOG_XMLRALSTRING) Then
 
-            Logger.LogMsg(LogDefs.eLogLevel.XML, "Sending:" & oEnv.XML, "", "")
+            Logger.LogMsg(LogDefs.eLogLevel.eLOG_XMLRALSTRING, "Sending:" & oEnv.XML, "", "")
 
         End If
         oEnvRs = oEnvProcess.ProcessMsgSync(oEnv)
-        If Logger.ShouldLog(LogDefs.eLogLevel.XML) Then
+        If Logger.ShouldLog(LogDefs.eLogLevel.eLOG_XMLRALSTRING) Then
 
-            Logger.LogMsg(LogDefs.eLogLevel.XML, "Received:" & oEnvRs.XML, "", "")
+            Logger.LogMsg(LogDefs.eLogLevel.eLOG_XMLRALSTRING, "Received:" & oEnvRs.XML, "", "")
 
         End If
         Me.PrepareResponseMessage(oEnvRs)
@@ -288,7 +288,7 @@ Public Class Sender
 
                 oIPM = Nothing
 
-                Logger.LogError(LogDefs.eLogLevel.eError, _
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, _
                                 "No send transport adaptor available for " & sAddressType, "", "")
 
 

@@ -545,6 +545,11 @@ Public Interface IEnvelopeProvider
     ''' <remarks>Nothing is returned if an XML cannot be determined from the XML supplied</remarks>
     Function GetEnvelopeType(Optional ByVal sXML As String = "", Optional ByRef oEnvOut As IEnvelopeProvider = Nothing) As String
 
+    ''' <summary>
+    ''' Returns the registered envelope provider that can read the XML.
+    ''' </summary>
+    Function GetEnvelopeImplementation(ByVal sXML As String) As IEnvelopeProvider
+
 
     'Checks if XML matches the type of thr envelope
 

@@ -8,6 +8,7 @@ Public Module Utils
     ''' <summary>
     ''' The left side is trimmed first, then the right.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function TrimStr(ByRef sOverallStringToSearch As String, ByRef sPartialStringToTrimOut As String) As String
 
         'Purpose : This function trims out any leading or trailing occurrences of sPartialStringToTrimOut from the string
@@ -108,6 +109,7 @@ Public Module Utils
     ''' <param name="sPath">The path that you wish to make relative. </param>
     ''' <param name="sRootPath">Not used; the default BRIRERA Root Path from the globals is always used</param>
     ''' <returns>The absolute path based on the supplied path and the BRIRERA Root Path.</returns>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function ExpandRelativePath(ByRef sPath As String, Optional ByRef sRootPath As String = "") As String
 
         ' Empty and rooted paths are returned unchanged. Path.Combine throws

@@ -142,7 +142,7 @@ Public Class InlineDocument
 
     End Function
 
-    Public Overrides Function ToString() As String
+    Public Overrides Function ToString() As String Implements Interfaces.Envelope.IInlineDocument.ToString
         Return GetAsString()
     End Function
 End Class

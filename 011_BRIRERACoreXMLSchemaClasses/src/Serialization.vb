@@ -149,12 +149,12 @@ Public Class XMLUtil
         Catch ex As Exception
             ExceptionManager.Publish(ex)
             m_Results &= " *** Error loading schema" & ex.ToString
-            Logger.LogError(LogDefs.eLogLevel.Exception, m_Results, "", "")
+            Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, m_Results, "", "")
             Throw ex
         End Try
         If m_Results <> "" Then
             Dim sMessage As String = "XSD Error when validating input to XSL translation against schema found at " & sXSDPath & " - error details follow:"
-            Logger.LogError(LogDefs.eLogLevel.Exception, sMessage, "", "")
+            Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, sMessage, "", "")
             Dim i As Integer
             ' Wrapping the collected ValidationError elements in one root makes them a single
             ' document, so each message can be logged on its own line.
@@ -166,11 +166,11 @@ Public Class XMLUtil
             xmlDoc.LoadXml(xml)
             el = xmlDoc.GetElementsByTagName("ValidationError")
             For i = 0 To el.Count - 1
-                Logger.LogError(LogDefs.eLogLevel.Exception, "XSD ERROR - " & el(i).InnerXml, "", "")
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "XSD ERROR - " & el(i).InnerXml, "", "")
             Next
             ' The whole input is logged at Debug level, so a large message produces a large
             ' log entry.
-            Logger.LogError(LogDefs.eLogLevel.Debug, "XML file was : " & sXmlToValidate, "", "")
+            Logger.LogError(LogDefs.eLogLevel.eLOG_DEBUG, "XML file was : " & sXmlToValidate, "", "")
             sMessage = "XSD Error when valicating input to XSL translation against " & sXSDPath & " - error details written to LOG.                          "
             ' Only the value "1" suppresses the exception; a missing setting counts as not
             ' "1", so the exception is thrown.
@@ -263,17 +263,17 @@ Namespace BRIRERAEnvelope
             End If
 
         End Sub
-        Overloads Function GetDocument(ByVal tDocumentName As System.Type, Optional ByVal bCopyDocument As Boolean = False) As IInlineDocument
+        Overloads Function GetDocument(ByVal tDocumentName As System.Type, Optional ByVal bCopyDocument As Boolean = False) As IInlineDocument Implements IEnvelope.GetDocument
             ' Documents are looked up by the type's short Name, so two types with the same
             ' name in different namespaces map to the same document.
             Return m_Envelope.GetDocument(tDocumentName.Name, bCopyDocument)
         End Function
-        Overloads Function GetDocument(ByVal tDocumentName As System.Type, ByVal lIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As IInlineDocument
+        Overloads Function GetDocument(ByVal tDocumentName As System.Type, ByVal lIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As IInlineDocument Implements IEnvelope.GetDocument
             Return m_Envelope.GetDocument(tDocumentName.Name, lIndex, bCopyDocument)
 
         End Function
 
-        Overloads Function GetDocumentAsObject(ByVal tDocumentName As System.Type, Optional ByVal bCopyDocument As Boolean = False) As Object
+        Overloads Function GetDocumentAsObject(ByVal tDocumentName As System.Type, Optional ByVal bCopyDocument As Boolean = False) As Object Implements IEnvelope.GetDocumentAsObject
             Dim oDocIn As InlineDocument = CType(m_Envelope.GetDocument(tDocumentName.Name, bCopyDocument), InlineDocument)
             If oDocIn Is Nothing Then
                 ' Fails with the full type name, so the caller never receives Nothing from
@@ -283,10 +283,10 @@ Namespace BRIRERAEnvelope
                 Return oDocIn.GetAsObject(tDocumentName, False)
             End If
         End Function
-        Overloads Function GetDocumentAsObject(ByVal tDocumentName As System.Type, ByVal lIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As Object
+        Overloads Function GetDocumentAsObject(ByVal tDocumentName As System.Type, ByVal lIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As Object Implements IEnvelope.GetDocumentAsObject
             Return m_Envelope.GetDocument(tDocumentName.Name, lIndex, bCopyDocument).GetAsObject(tDocumentName, False)
         End Function
-        Overloads Function GetDocument(ByVal tDocumentName As System.Type, ByVal lIndex As Long, ByVal lReturnedDocIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As IInlineDocument
+        Overloads Function GetDocument(ByVal tDocumentName As System.Type, ByVal lIndex As Long, ByVal lReturnedDocIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As IInlineDocument Implements IEnvelope.GetDocument
             Return m_Envelope.GetDocument(tDocumentName.Name, lIndex, lReturnedDocIndex, bCopyDocument)
         End Function
 
@@ -299,7 +299,7 @@ Namespace BRIRERAEnvelope
             Return m_Envelope.PrettyFormatXML(sXML)
         End Function
 
-        Public ReadOnly Property MessageType() As String
+        Public ReadOnly Property MessageType() As String Implements IEnvelope.MessageType
             Get
                 Return m_Envelope.XMLSchemaName
             End Get
@@ -309,7 +309,7 @@ Namespace BRIRERAEnvelope
         ''' Setting the XML replaces the provider with one matched to the new XML before loading
         ''' it.
         ''' </summary>
-        Public Property XML() As String
+        Public Property XML() As String Implements IEnvelope.XML
             Get
                 Return ToXML()
             End Get
@@ -328,20 +328,20 @@ Namespace BRIRERAEnvelope
             End Get
         End Property
 
-        Public Overrides Sub SwapToAndFromAddresses()
+        Public Overrides Sub SwapToAndFromAddresses() Implements IEnvelope.SwapToAndFromAddresses
             MyBase.SwapToAndFromAddresses()
         End Sub
 
 
-        Public Overrides Sub SetInternalEnvelope(ByVal oEnv As BRIRERA.Core.Interfaces.Envelope.IEnvelopeProvider)
+        Public Overrides Sub SetInternalEnvelope(ByVal oEnv As BRIRERA.Core.Interfaces.Envelope.IEnvelopeProvider) Implements IEnvelope.SetInternalEnvelope
             MyBase.SetInternalEnvelope(oEnv)
         End Sub
 
-        Public Overrides Function GetInternalEnvelope() As BRIRERA.Core.Interfaces.Envelope.IEnvelopeProvider
+        Public Overrides Function GetInternalEnvelope() As BRIRERA.Core.Interfaces.Envelope.IEnvelopeProvider Implements IEnvelope.GetInternalEnvelope
             Return MyBase.GetInternalEnvelope
         End Function
 
-        Public Overrides Property DefaultEnvelopeType() As String
+        Public Overrides Property DefaultEnvelopeType() As String Implements IEnvelope.DefaultEnvelopeType
             Get
                 Return MyBase.DefaultEnvelopeType
             End Get

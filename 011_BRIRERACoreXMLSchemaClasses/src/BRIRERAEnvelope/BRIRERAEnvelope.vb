@@ -116,14 +116,14 @@ Namespace BRIRERAEnvelope
                     sObjectName).Unwrap()
                 End If
                 If o Is Nothing Then
-                    BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLogLevelError, "Could not create object!", "", "")
+                    BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, "Could not create object!", "", "")
                     Return Nothing
                 End If
                 Return o
 
             Catch ex As Exception
                 Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(ex)
-                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLogLevelError, ex.ToString, "", "")
+                BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, ex.ToString, "", "")
             End Try
 
         End Function
@@ -358,7 +358,7 @@ Namespace BRIRERAEnvelope
             m_Envelope.SetCustomParam(sParamName, sParamValue)
         End Sub
 
-        Public Overrides Function ToString() As String
+        Public Overrides Function ToString() As String Implements IEnvelopeProvider.ToString
             Return m_Envelope.ToString()
         End Function
 
@@ -434,7 +434,7 @@ Namespace BRIRERAEnvelope
                 '   of the envelope that originally called this method
                 '   and use the given envelope type.
                 If m_Envelope Is Nothing Then
-                    BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLogLevelError, "m_Envelope has not been set.!!!", "", "")
+                    BRIRERA.Core.Services.Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_ERROR, "m_Envelope has not been set.!!!", "", "")
                     Throw New Exception("m_Envelope has not been set.!!!")
                 End If
                 Return m_Envelope.GetEnvelopeType("", Nothing)

@@ -6,7 +6,24 @@ Imports BRIRERA.Core.Util
 Namespace BRIRERAEnvelope
 
 #Region " Proxy for Partial class "
+    Partial Public Class BRIRERAEnvelopeProvider
+        Public header As header
+        Public body As body
+        <XmlIgnore()> Public m_lNumDocs As Long
+        Public Shared m_csEnvelopeName As String
+    End Class
+
+    Partial Public Class manifest
+        <XmlIgnore()> Public m_oParent As BRIRERAEnvelopeProvider
+    End Class
+
+    Partial Public Class documentCol
+        <NonSerialized()> Public m_oParent As BRIRERAEnvelopeProvider
+    End Class
+
     Partial Public Class header
+        <XmlIgnore()> Public m_oParent As BRIRERAEnvelopeProvider
+
 
         ''' <summary>
         ''' XmlSerializer needs this public parameterless constructor. It leaves manifest as

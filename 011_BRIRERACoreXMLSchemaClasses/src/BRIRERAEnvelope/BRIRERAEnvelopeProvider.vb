@@ -335,7 +335,7 @@ Namespace BRIRERAEnvelope
             ' A validation failure is only logged. The XML is still returned to the caller.
             If Not Me.ValidateXMLAgainstXSD(sXMLMessage, "ValidationOnSerialize", sErrorMessage) Then
                 'the XML did not validate against the format
-                Logger.LogError(eLogLevel.[Error], sErrorMessage, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, sErrorMessage, "", "")
             End If
 
             Return sXMLMessage
@@ -368,7 +368,7 @@ Namespace BRIRERAEnvelope
             ' As on serialize, a failed validation is logged and loading continues.
             If Not Me.ValidateXMLAgainstXSD(sXMLEnv, "ValidationOnDeserialize", sErrorMessage) Then
                 'the XML did not validate against the format
-                Logger.LogError(eLogLevel.[Error], sErrorMessage, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, sErrorMessage, "", "")
             End If
 
             ''' Here we need to create an XML Namespace manager in order to retrieve documents and attachments from the body of the envelope
@@ -513,7 +513,7 @@ Namespace BRIRERAEnvelope
                 ' is rejected with -1 and nothing is added. List.Insert shifts later body
                 ' documents up by one.
                 If lDocumentIndex > m_lNumDocs Then
-                    Logger.LogError(eLogLevel.[Error], "Cannot insert document at a position more than 1 greater than the current document count!", "", "")
+                    Logger.LogError(eLogLevel.eLOG_ERROR, "Cannot insert document at a position more than 1 greater than the current document count!", "", "")
                     Return -1
                 End If
                 ' Insert into the body. 
@@ -590,7 +590,7 @@ Namespace BRIRERAEnvelope
         Public Function GetDocumentInternal(Optional ByVal sDocumentName As String = "", Optional ByVal lDocIndex As Long = -1, Optional ByVal bCopyDocument As Boolean = False, Optional ByVal lReturnedDocIndex As Long = -1) As XmlDocument
 
             Dim oReturnDoc As XmlDocument
-            Dim oReturnStatus As eEnvelopeStatus = eEnvelopeStatus.eNoErrors
+            Dim oReturnStatus As eEnvelopeStatus = eEnvelopeStatus.eSuccess
             Dim i As Long = 0
             Dim lSearchCount As Long = 0
 
@@ -621,8 +621,8 @@ Namespace BRIRERAEnvelope
                             Try
                                 oReturnDoc = Me.body.documentBody.Item(lDocIndex)
                                 If oReturnDoc Is Nothing Then
-                                    oReturnStatus = eEnvelopeStatus.eWarning
-                                    Logger.LogError(eLogLevel.[Error], "Index out of range", "", "")
+                                    oReturnStatus = eEnvelopeStatus.eWarnings
+                                    Logger.LogError(eLogLevel.eLOG_ERROR, "Index out of range", "", "")
                                 Else
                                     '' set the ReturnedDocument index to be the index for the actual doc being returned. 
                                     lReturnedDocIndex = i
@@ -640,7 +640,7 @@ Namespace BRIRERAEnvelope
                                 If oReturnDoc Is Nothing Then
                                     '' Inconsistent hearer - body lists - ERROR
                                     oReturnStatus = eEnvelopeStatus.eInconsistentEnvelope
-                                    Logger.LogError(eLogLevel.[Error], "Inconsistent Envelope - Body does not match header - ", "", "")
+                                    Logger.LogError(eLogLevel.eLOG_ERROR, "Inconsistent Envelope - Body does not match header - ", "", "")
                                     Throw New Exception("Inconsistent Envelope - Body does not match header - ")
                                 Else
                                     lReturnedDocIndex = i
@@ -650,7 +650,7 @@ Namespace BRIRERAEnvelope
                                 ''' Inconsistent Envelope - ERROR
                                 Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(XcpError)
                                 oReturnStatus = eEnvelopeStatus.eInconsistentEnvelope
-                                Logger.LogError(eLogLevel.[Error], "Inconsistent Envelope - Body does not match header - " & XcpError.ToString, "", "")
+                                Logger.LogError(eLogLevel.eLOG_ERROR, "Inconsistent Envelope - Body does not match header - " & XcpError.ToString, "", "")
                                 Throw XcpError
                             Finally
 
@@ -668,7 +668,7 @@ Namespace BRIRERAEnvelope
                 '' it has failed, so, raise the exception.
                 Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(XcpError)
 
-                Logger.LogError(eLogLevel.[Error], "Inconsistent Envelope - Body does not match header - " & XcpError.ToString, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, "Inconsistent Envelope - Body does not match header - " & XcpError.ToString, "", "")
 
                 Throw XcpError
             End Try
@@ -682,25 +682,25 @@ Namespace BRIRERAEnvelope
 
             ' Every status other than no-errors and warning counts as an error, including an
             ' inconsistent envelope.
-            Return Not (Me.GetMsgStatus(sXML) = eEnvelopeStatus.eNoErrors Or Me.GetMsgStatus(sXML) = eEnvelopeStatus.eWarning)
+            Return Not (Me.GetMsgStatus(sXML) = eEnvelopeStatus.eSuccess Or Me.GetMsgStatus(sXML) = eEnvelopeStatus.eWarnings)
 
         End Function
 
         Public Overloads Function IsError(ByVal oesbEnv As BRIRERAEnvelopeProvider) As Boolean
 
-            Return Not (Me.GetMsgStatus(oesbEnv) = eEnvelopeStatus.eNoErrors Or Me.GetMsgStatus(oesbEnv) = eEnvelopeStatus.eWarning)
+            Return Not (Me.GetMsgStatus(oesbEnv) = eEnvelopeStatus.eSuccess Or Me.GetMsgStatus(oesbEnv) = eEnvelopeStatus.eWarnings)
 
         End Function
 
         Public Overrides Function IsWarning(ByVal sXML As String) As Boolean
 
-            Return (Me.GetMsgStatus(sXML) = eEnvelopeStatus.eWarning)
+            Return (Me.GetMsgStatus(sXML) = eEnvelopeStatus.eWarnings)
 
         End Function
 
         Public Overloads Function IsWarning(ByVal oesbEnv As BRIRERAEnvelopeProvider) As Boolean
 
-            Return (Me.GetMsgStatus(oesbEnv) = eEnvelopeStatus.eWarning)
+            Return (Me.GetMsgStatus(oesbEnv) = eEnvelopeStatus.eWarnings)
 
         End Function
 
@@ -718,7 +718,7 @@ Namespace BRIRERAEnvelope
 
         Public Overloads Function GetMsgStatus(ByVal oesbEnv As BRIRERAEnvelopeProvider) As eEnvelopeStatus
 
-            Dim eReturn As eEnvelopeStatus = eEnvelopeStatus.eNoErrors
+            Dim eReturn As eEnvelopeStatus = eEnvelopeStatus.eSuccess
             Dim oErrorXML As XMLSchemaClasses.ErrorXML.ErrorXML
             Dim lIndex As Long = 0
 
@@ -739,14 +739,14 @@ Namespace BRIRERAEnvelope
                             If Not oErrorXML Is Nothing Then
 
                                 If oErrorXML.ErrorEntry.Count > 0 Then
-                                    eReturn = eEnvelopeStatus.eError
+                                    eReturn = eEnvelopeStatus.eErrors
                                     Exit For 'we have an error state exit for
                                 Else
                                     If oErrorXML.WarningEntry.Count > 0 Then
-                                        eReturn = eEnvelopeStatus.eWarning
+                                        eReturn = eEnvelopeStatus.eWarnings
                                         Exit For 'we are in a warning state. Not terminal
                                     Else
-                                        eReturn = eEnvelopeStatus.eNoErrors
+                                        eReturn = eEnvelopeStatus.eSuccess
                                     End If
                                 End If
 
@@ -759,21 +759,21 @@ Namespace BRIRERAEnvelope
                             End If
                         Catch XcpError As Exception
                             Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(XcpError)
-                            Logger.LogError(eLogLevel.[Error], "eEnvelopeStatus.eInconsistentEnvelope. " & XcpError.ToString, "", "")
+                            Logger.LogError(eLogLevel.eLOG_ERROR, "eEnvelopeStatus.eInconsistentEnvelope. " & XcpError.ToString, "", "")
                             eReturn = eEnvelopeStatus.eInconsistentEnvelope
                             Exit For
                         Finally
 
                         End Try
                     Else
-                        eReturn = eEnvelopeStatus.eNoErrors
+                        eReturn = eEnvelopeStatus.eSuccess
                     End If
 
                 Next
                 Return eReturn
             Catch XcpError As Exception
                 Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(XcpError)
-                Logger.LogError(eLogLevel.[Error], XcpError.ToString, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, XcpError.ToString, "", "")
                 Throw XcpError
             End Try
         End Function
@@ -795,7 +795,7 @@ Namespace BRIRERAEnvelope
                     Return False
                 End If
             Catch XcpError As Exception
-                Logger.LogError(eLogLevel.[Error], "Error Parsing envelope:" & XcpError.Message, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, "Error Parsing envelope:" & XcpError.Message, "", "")
                 Return False
             End Try
 
@@ -914,7 +914,7 @@ Namespace BRIRERAEnvelope
 
             Catch ex As Exception
                 ExceptionManager.Publish(ex)
-                Logger.LogError(eLogLevel.[Error], ex.ToString, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, ex.ToString, "", "")
 
             End Try
 
@@ -958,7 +958,7 @@ Namespace BRIRERAEnvelope
 
             Catch ex As Exception
                 ExceptionManager.Publish(ex)
-                Logger.LogError(eLogLevel.[Error], ex.ToString, "", "")
+                Logger.LogError(eLogLevel.eLOG_ERROR, ex.ToString, "", "")
 
             End Try
 

@@ -135,7 +135,7 @@ Namespace SYTATIAEnvelope
             End Get
             Set(ByVal Value As String)
                 If Me.header Is Nothing = True Then
-                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Header is Nothing!", "", "")
+                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Header is Nothing!", "", "")
                 End If
                 ' Missing delivery, from and state nodes are created so the assignment below has a
                 ' target.
@@ -175,7 +175,7 @@ Namespace SYTATIAEnvelope
             End Get
             Set(ByVal Value As String)
                 If Me.header Is Nothing = True Then
-                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Header is Nothing!", "", "")
+                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Header is Nothing!", "", "")
                 End If
                 If Me.header.delivery Is Nothing = True Then
                     Me.header.delivery = New delivery
@@ -207,7 +207,7 @@ Namespace SYTATIAEnvelope
             End Get
             Set(ByVal Value As String)
                 If Me.header Is Nothing = True Then
-                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Header is Nothing!", "", "")
+                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Header is Nothing!", "", "")
                 End If
                 If Me.header.delivery Is Nothing = True Then
                     Me.header.delivery = New delivery
@@ -945,7 +945,7 @@ Namespace SYTATIAEnvelope
                 ' AppendChild returns the node it appended, so this branch covers only a Nothing
                 ' return.
                 If elSubject.AppendChild(elParentNode) Is Nothing Then
-                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Error trying to add custom node ==>" & sParamNodeName, "", "")
+                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Error trying to add custom node ==>" & sParamNodeName, "", "")
                     Throw New System.Exception("Error trying to add custom node ==>" & sParamNodeName)
                 End If
             End If
@@ -1015,19 +1015,19 @@ Namespace SYTATIAEnvelope
         Overrides Function IsError(ByVal sXML As String) As Boolean
             ' ERROR and FATAL both count as errors. GetMsgStatus runs twice, so the text is parsed
             ' into two envelopes.
-            Return Not (GetMsgStatus(sXML) = eEnvelopeStatus.OK Or GetMsgStatus(sXML) = eEnvelopeStatus.WARNING)
+            Return Not (GetMsgStatus(sXML) = eEnvelopeStatus.eSuccess Or GetMsgStatus(sXML) = eEnvelopeStatus.eWarnings)
         End Function
 
         Public Overloads Function IsError(ByVal oSytatiaEnv As SYTATIAEnvelope) As Boolean
-            Return Not (GetMsgStatus(oSytatiaEnv) = eEnvelopeStatus.OK Or GetMsgStatus(oSytatiaEnv) = eEnvelopeStatus.WARNING)
+            Return Not (GetMsgStatus(oSytatiaEnv) = eEnvelopeStatus.eSuccess Or GetMsgStatus(oSytatiaEnv) = eEnvelopeStatus.eWarnings)
         End Function
 
         Overrides Function IsWarning(ByVal sXML As String) As Boolean
-            Return GetMsgStatus(sXML) = eEnvelopeStatus.WARNING
+            Return GetMsgStatus(sXML) = eEnvelopeStatus.eWarnings
         End Function
 
         Overloads Function IsWarning(ByVal oSytatiaEnv As SYTATIAEnvelope) As Boolean
-            Return GetMsgStatus(oSytatiaEnv) = eEnvelopeStatus.WARNING
+            Return GetMsgStatus(oSytatiaEnv) = eEnvelopeStatus.eWarnings
         End Function
 
         Overrides Function GetMsgStatus(ByVal sXML As String) As BRIRERA.Core.Interfaces.Envelope.eEnvelopeStatus
@@ -1038,7 +1038,7 @@ Namespace SYTATIAEnvelope
         End Function
 
         Overloads Function GetMsgStatus(ByVal oSYTATIAEnv As SYTATIAEnvelope) As BRIRERA.Core.Interfaces.Envelope.eEnvelopeStatus
-            Dim eResult As eEnvelopeStatus = eEnvelopeStatus.OK
+            Dim eResult As eEnvelopeStatus = eEnvelopeStatus.eSuccess
             Dim lDocCount As Long = 0
             Dim oEnv As SYTATIAEnvelope
             Dim oErrorXML As BRIRERA.Core.XMLSchemaClasses.ErrorXML.ErrorXML
@@ -1059,32 +1059,32 @@ Namespace SYTATIAEnvelope
                             If Not oErrorXML Is Nothing Then   ' We found a document and it maps correctly to an error document 
                                 ' Errors outrank warnings within the same ErrorXML document.
                                 If oErrorXML.ErrorEntry.Count > 0 Then
-                                    eResult = eEnvelopeStatus.[ERROR]
+                                    eResult = eEnvelopeStatus.eErrors
                                     Exit For
                                 ElseIf oErrorXML.WarningEntry.Count > 0 Then
-                                    eResult = eEnvelopeStatus.Warning
+                                    eResult = eEnvelopeStatus.eWarnings
                                     Exit For
                                 Else
-                                    eResult = eEnvelopeStatus.OK
+                                    eResult = eEnvelopeStatus.eSuccess
                                     Exit Function
                                 End If
                             Else ' The Error Document type does not map cleanly to the class itself - this is a fatal error
-                                eResult = eEnvelopeStatus.Fatal
+                                eResult = eEnvelopeStatus.eFailed
                                 Exit For
                             End If
                         Catch e As Exception
                             ExceptionManagement.ExceptionManager.Publish(e)
-                            eResult = eEnvelopeStatus.Fatal   'There is an error when it ideally will be fine.
+                            eResult = eEnvelopeStatus.eFailed   'There is an error when it ideally will be fine.
                             Exit For
                         End Try
                     Else
-                        eResult = eEnvelopeStatus.OK
+                        eResult = eEnvelopeStatus.eSuccess
                     End If
                 Next
                 Return eResult
             Catch e As Exception
                 ExceptionManagement.ExceptionManager.Publish(e)
-                Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, e.ToString(), "", "")
+                Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, e.ToString(), "", "")
                 Throw (e)
             End Try
         End Function
@@ -1116,7 +1116,7 @@ Namespace SYTATIAEnvelope
 
         Protected Function GetDocumentInternal(ByVal sDocumentName As String, ByVal bGetDocAsElement As Boolean, Optional ByVal lDocIndex As Long = 0, Optional ByVal lReturnedDocIndex As Long = -1) As System.Xml.XmlElement
             Dim oElement As System.Xml.XmlElement
-            Dim eStatus As eEnvelopeStatus = eEnvelopeStatus.OK
+            Dim eStatus As eEnvelopeStatus = eEnvelopeStatus.eSuccess
 
             ' Initializing to long instead of Integer now.  This makes code more scalable.
             ' in the future.  There is infinitesimal performance improvements by using
@@ -1219,8 +1219,8 @@ Namespace SYTATIAEnvelope
                                     End If
                                     ' An index out of range is logged and the loop goes on;
                                     ' eStatus is not returned.
-                                    eStatus = eEnvelopeStatus.WARNING
-                                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Index out of range", "", "")
+                                    eStatus = eEnvelopeStatus.eWarnings
+                                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Index out of range", "", "")
                                 Catch
                                     ' We want to continue the test
                                     '=============================
@@ -1241,16 +1241,16 @@ Namespace SYTATIAEnvelope
                                         'index will always equal lDocIndex 
                                         Return oElement
                                     End If
-                                    eStatus = eEnvelopeStatus.Fatal
-                                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Inconsistent Envelope - Body does not match header - ", "", "")
+                                    eStatus = eEnvelopeStatus.eFailed
+                                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Inconsistent Envelope - Body does not match header - ", "", "")
                                     ' This throw is caught by the Catch below and again by the
                                     ' outer Catch, so the failure is published and logged at both
                                     ' levels before it reaches the caller.
                                     Throw New System.Exception("Inconsistent Envelope - Body does not match header - ")
                                 Catch e As Exception
                                     ExceptionManagement.ExceptionManager.Publish(e)
-                                    eStatus = eEnvelopeStatus.Fatal
-                                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Inconsistent Envelope - Body does not match header - " & e.ToString(), "", "")
+                                    eStatus = eEnvelopeStatus.eFailed
+                                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Inconsistent Envelope - Body does not match header - " & e.ToString(), "", "")
                                     Throw e
                                 End Try
                             End If
@@ -1263,7 +1263,7 @@ Namespace SYTATIAEnvelope
                     Next
                 Catch e As Exception
                     ExceptionManagement.ExceptionManager.Publish(e)
-                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Inconsistent Envelope - Body does not match header - " & e.ToString(), "", "")
+                    Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Inconsistent Envelope - Body does not match header - " & e.ToString(), "", "")
                     Throw e
                 End Try
             End If
@@ -1294,7 +1294,7 @@ Namespace SYTATIAEnvelope
                     Return False
                 End If
             Catch e As Exception
-                Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.FATAL, "Error Parsing envelope:" & e.Message, "", "")
+                Logger.LogError(BRIRERA.Core.Interfaces.Logging.LogDefs.eLogLevel.eLOG_FATAL, "Error Parsing envelope:" & e.Message, "", "")
                 Return False
             End Try
         End Function

@@ -2,6 +2,19 @@ Imports BRIRERA.Core.Util.Timer
 Imports BRIRERA.Core.Interfaces.Envelope
 
 Namespace SYTATIAEnvelope
+    ''' <summary>
+    ''' The header is serialized on its own; docEnvelope holds the biztalk_1 document that the
+    ''' el* members point into.
+    ''' </summary>
+    Partial Public Class SYTATIAEnvelope
+        Public header As header
+        <NonSerialized()> Protected Friend docEnvelope As Xml.XmlDocument
+        <NonSerialized()> Protected Friend elBiztalk_1 As Xml.XmlElement
+        <NonSerialized()> Protected Friend elHeader As Xml.XmlElement
+        <NonSerialized()> Protected Friend elBody As Xml.XmlElement
+        <NonSerialized()> Protected Friend elSubject As Xml.XmlElement
+    End Class
+
     <System.SerializableAttribute(), System.Xml.Serialization.XmlRootAttribute("", IsNullable:=False)> _
     Public Class header
         ''' <summary>
