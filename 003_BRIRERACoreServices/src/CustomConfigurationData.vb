@@ -10,7 +10,6 @@ Imports System.Configuration
 ''' the expected XML element name.
 ''' </summary>
 Public Class CustomConfigurationData
-    Inherits ConfigurationSection
 
 
     Private _ContextManager As ContextManagerCfg
