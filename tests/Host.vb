@@ -7,6 +7,32 @@ Module Host
     End Sub
 
     ''' <summary>
+    ''' Runs fCall in a new application domain whose .config is this one with the given
+    ''' appSettings entries added (or, with sConfig set, the whole .config given).
+    ''' </summary>
+    Function RunWithAppSettings(ByVal sSettings As String, ByVal fCall As Func(Of Boolean), Optional ByVal sConfig As String = Nothing) As Boolean
+        Dim sFile As String = IO.Path.GetTempFileName()
+        If sConfig Is Nothing Then sConfig = IO.File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile).Replace("<appSettings>", "<appSettings>" & sSettings)
+        IO.File.WriteAllText(sFile, sConfig)
+        Dim oSetup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sFile}
+        Dim oDomain As AppDomain = AppDomain.CreateDomain("Settings", Nothing, oSetup)
+        Try
+            Dim oRunner = CType(oDomain.CreateInstanceAndUnwrap(GetType(Runner).Assembly.FullName, GetType(Runner).FullName), Runner)
+            Return oRunner.Run(fCall.Method.DeclaringType.AssemblyQualifiedName, fCall.Method.Name)
+        Finally
+            AppDomain.Unload(oDomain)
+        End Try
+    End Function
+
+    Class Runner
+        Inherits MarshalByRefObject
+        Function Run(ByVal sType As String, ByVal sMethod As String) As Boolean
+            Start()
+            Return CBool(Type.GetType(sType).GetMethod(sMethod).Invoke(Nothing, Nothing))
+        End Function
+    End Class
+
+    ''' <summary>
     ''' Collects what is written to the trace listeners while it is attached.
     ''' </summary>
     Class TraceCapture

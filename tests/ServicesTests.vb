@@ -20,21 +20,13 @@ Public Class ServicesTests
 
     <Fact>
     Public Sub MissingSectionIsReported()
-        Dim sConfig As String = Path.GetTempFileName()
-        IO.File.WriteAllText(sConfig, "<configuration><appSettings /></configuration>")
-        Dim oSetup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sConfig}
-        Dim oDomain As AppDomain = AppDomain.CreateDomain("NoConfig", Nothing, oSetup)
-        Try
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() oDomain.DoCallBack(AddressOf CreateContextManager))
-            Assert.Equal("no config on provider.", ex.Message)
-        Finally
-            AppDomain.Unload(oDomain)
-        End Try
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() Host.RunWithAppSettings("", AddressOf CreateContextManager, "<configuration><appSettings /></configuration>"))
+        Assert.Equal("no config on provider.", ex.InnerException.Message)
     End Sub
 
-    Private Shared Sub CreateContextManager()
-        ContextManager.getContextManager()
-    End Sub
+    Public Shared Function CreateContextManager() As Boolean
+        Return ContextManager.getContextManager() IsNot Nothing
+    End Function
 
     <Fact>
     Public Sub ConfiguredClientContextManagerKeepsContexts()

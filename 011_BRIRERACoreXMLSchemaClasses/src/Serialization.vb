@@ -139,8 +139,9 @@ Public Class XMLUtil
             ' that namespace are checked against it.
             oXmlValidator.Schemas.Add(sSchemaNamespace, myXmlSchema)
 
-            ' Do not resolve external entities or DTDs referenced by the input
-            oXmlValidator.XmlResolver = Nothing
+            ' Do not resolve external entities or DTDs referenced by the input; set on the
+            ' wrapped reader, since Mono drops the added schema when the validator has none.
+            oXmlReader.XmlResolver = Nothing
 
             oXml.Load(oXmlValidator)
 
@@ -244,6 +245,7 @@ Namespace BRIRERAEnvelope
         End Sub
         Public Sub New(ByVal oEnvXMLDoc As XmlDocument)
             init(oEnvXMLDoc.OuterXml)
+            m_Envelope.FromXMLDocument(oEnvXMLDoc)
         End Sub
         Public Sub New(ByVal iEnv As IEnvelope)
             SetInternalEnvelope(iEnv.GetInternalEnvelope)

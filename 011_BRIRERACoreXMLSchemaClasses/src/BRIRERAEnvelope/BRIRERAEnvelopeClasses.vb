@@ -46,8 +46,8 @@ Namespace BRIRERAEnvelope
 
 #Region " Static Classes for Envelope XML "
     <System.SerializableAttribute(), _
-    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
    Partial Public Class header
         ''' <summary>
         ''' delivery, systems and service are created up front. manifest and custom start as
@@ -66,8 +66,8 @@ Namespace BRIRERAEnvelope
     End Class
 
     <System.SerializableAttribute(), _
-    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
    Public Class delivery
         Public message As New message()
         ''' <summary>
@@ -80,8 +80,8 @@ Namespace BRIRERAEnvelope
     End Class
 
     <System.SerializableAttribute(), _
-    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class message
         Public senderMessageID, receiverMessageID, sent, subject As String
 
@@ -94,8 +94,8 @@ Namespace BRIRERAEnvelope
     End Class
 
     <System.SerializableAttribute(), _
-    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+    System.Xml.Serialization.XmlTypeAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+    System.Xml.Serialization.XmlRootAttribute(Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
    Public Class body
         ''' <summary>
         ''' Each document is written as its own repeated documentBody element, with no wrapper.
@@ -110,8 +110,8 @@ Namespace BRIRERAEnvelope
     ''' XML.
     ''' </summary>
     <System.SerializableAttribute(), _
-    System.Xml.Serialization.XmlTypeAttribute("system", Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-    System.Xml.Serialization.XmlRootAttribute("system", Namespace:="urn:example-com:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+    System.Xml.Serialization.XmlTypeAttribute("system", Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+    System.Xml.Serialization.XmlRootAttribute("system", Namespace:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class CSystem
         Public adminID, systemID, url, environment As String
         ''' <summary>

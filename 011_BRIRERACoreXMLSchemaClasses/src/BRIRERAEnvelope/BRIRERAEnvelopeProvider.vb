@@ -532,6 +532,9 @@ Namespace BRIRERAEnvelope
                 '' this is an example of having to de serialize to get the correct namespace and node name
                 Me.header.manifest.document(lDocumentIndex).description = oXmlDocumentToAdd.DocumentElement.NamespaceURI
                 Me.header.manifest.document(lDocumentIndex).name = oXmlDocumentToAdd.DocumentElement.Name
+
+                m_lNumDocs += 1
+                Return lDocumentIndex
             Else
                 ' Add to the end of the body. 
                 If Me.body.documentBody Is Nothing Then
@@ -854,8 +857,12 @@ Namespace BRIRERAEnvelope
 
         Public Overrides Function GetDocuments() As IList(Of Interfaces.Envelope.IInlineDocument)
 
-            ' This is a typed view of the manifest entries, not of the body XML documents.
-            Return Wintellect.PowerCollections.Algorithms.TypedAs(Of BRIRERA.Core.Interfaces.Envelope.IInlineDocument)(Me.header.manifest.document)
+            ' The body documents in manifest order, each as an IInlineDocument.
+            Dim oDocs As New List(Of Interfaces.Envelope.IInlineDocument)
+            For lIndex As Long = 0 To m_lNumDocs - 1
+                oDocs.Add(Me.GetDocument(lIndex, False))
+            Next
+            Return oDocs
 
         End Function
 

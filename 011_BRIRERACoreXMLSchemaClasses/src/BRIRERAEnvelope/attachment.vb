@@ -6,8 +6,8 @@ Namespace BRIRERAEnvelope
 ''' when read, so surrounding whitespace never reaches the serialized XML.
 ''' </summary>
 <System.SerializableAttribute(), _
- System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
- System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+ System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
 Public Class attachment
     Implements IAttachment
 
@@ -118,8 +118,8 @@ End Class
     End Class
 
     <System.SerializableAttribute()> _
-    <System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3")> _
-    <System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+    <System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3")> _
+    <System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class document
         ''' <summary>
         ''' Name starts as "" so XmlSerializer always writes it. The other fields stay Nothing and
@@ -133,8 +133,8 @@ End Class
 
 
     <System.SerializableAttribute(), _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Partial Public Class manifest
         Public Sub New()
             MyBase.New()
@@ -167,8 +167,8 @@ End Class
 
 
     <System.SerializableAttribute(), _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class service
         ''' <summary>
         ''' Name starts as "" so it is always written. Version, context and description are written
@@ -186,8 +186,8 @@ End Class
     ''' usually belongs on the other too.
     ''' </summary>
     <System.SerializableAttribute(), _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class from
 
         Public address As String
@@ -198,8 +198,8 @@ End Class
 
 
     <System.SerializableAttribute(), _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class state
 
         Public handle As String
@@ -210,8 +210,8 @@ End Class
 
 
     <System.SerializableAttribute(), _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
-     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:selvanor:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3"), _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="urn:keystroke-com-au:BRIRERA:Envelope:BRIRERAEnvelope:Version:1-0-3", IsNullable:=False)> _
     Public Class [to]
 
         Public address As String

@@ -277,13 +277,13 @@ Namespace SYTATIAEnvelope
 
         Overrides Function GetDocument(ByVal sDocumentName As String, ByVal lIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As BRIRERA.Core.Interfaces.Envelope.IInlineDocument
             Dim oDocOut As System.Xml.XmlElement
-            oDocOut = Me.GetDocumentInternal(CStr(sDocumentName), CBool(lIndex <> 0), CLng(bCopyDocument), -1)
+            oDocOut = Me.GetDocumentInternal(CStr(sDocumentName), True, lIndex, -1)
             Return New InlineDocument(oDocOut, bCopyDocument)
         End Function
 
         Overrides Function GetDocument(ByVal sDocumentName As String, ByVal lIndex As Long, ByVal lReturnedDocIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As BRIRERA.Core.Interfaces.Envelope.IInlineDocument
             Dim oDocOut As System.Xml.XmlElement
-            oDocOut = Me.GetDocumentInternal(CStr(sDocumentName), CBool(lIndex <> 0), CLng(0), lReturnedDocIndex)
+            oDocOut = Me.GetDocumentInternal(CStr(sDocumentName), True, lIndex, lReturnedDocIndex)
             Return New InlineDocument(oDocOut, bCopyDocument)
         End Function
 
@@ -517,8 +517,12 @@ Namespace SYTATIAEnvelope
         ' this envelope.
         '-----------------------------------------------------------
         Overrides Function GetDocuments() As System.Collections.Generic.IList(Of BRIRERA.Core.Interfaces.Envelope.IInlineDocument)
-            ' The list is built from the header manifest entries, not from the body elements.
-            Return Algorithms.TypedAs(Of BRIRERA.Core.Interfaces.Envelope.IInlineDocument)(Me.header.manifest.document)
+            ' The body documents in manifest order, each as an IInlineDocument.
+            Dim oDocs As New List(Of BRIRERA.Core.Interfaces.Envelope.IInlineDocument)
+            For lIndex As Long = 0 To lNumDocs - 1
+                oDocs.Add(Me.GetDocument(lIndex, False))
+            Next
+            Return oDocs
         End Function
 
         ' Does the delivery toEnvelope have any attachments?'
@@ -1234,11 +1238,11 @@ Namespace SYTATIAEnvelope
                                     'Set the return value to the first loop found for passed in name
                                     'identical to index
 
-                                    oElement = GetDocumentInternal(lDocIndex, True)
+                                    oElement = GetDocumentInternal(lLoop, True)
                                     If Not oElement Is Nothing Then  ' Document name checking is
                                         'handled in BRIRERAFunctions utility class
                                         lReturnedDocIndex = lLoop
-                                        'index will always equal lDocIndex 
+                                        'the body index of the nth document of that name
                                         Return oElement
                                     End If
                                     eStatus = eEnvelopeStatus.eFailed
