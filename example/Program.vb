@@ -1,0 +1,31 @@
+Imports BRIRERA.Core.Interfaces.Envelope
+Imports BRIRERA.Core.XMLSchemaClasses
+Imports BRIRERA.Core.XMLSchemaClasses.BRIRERAEnvelope
+Imports BRIRERA.Core.XMLSchemaClasses.Management.CIMRetrieveLogsRQ
+Imports BRIRERA.Core.Adaptors.Transport.RequestHandlerProxy
+
+''' <summary>
+''' Asks a BRIRERA server for the logs of the given hosts and prints its response envelope.
+''' Usage: BRIRERAExample.exe URL HTTP|SOAP|MSMQ [HOST ...]
+''' </summary>
+Module Program
+    Function Main(ByVal args() As String) As Integer
+        If args.Length < 2 Then
+            Console.Error.WriteLine("Usage: BRIRERAExample.exe URL HTTP|SOAP|MSMQ [HOST ...]")
+            Return 2
+        End If
+        ' The host application's part: where relative BRIRERA paths start.
+        BRIRERA.Core.Util.BRIRERAGlobalVariables.m_sBRIRERARootPath = AppDomain.CurrentDomain.BaseDirectory
+
+        Dim oRequest As New CIMRetrieveLogsRQ With {.MessageID = Guid.NewGuid.ToString, .EndTimestamp = BRIRERA.Core.Util.Timer.NowAsString, .Host = args.Skip(2).ToArray}
+        Dim oEnv As New Envelope
+        oEnv.FromAddress = "APP:BRIRERAExample"
+        oEnv.MessageID = oRequest.MessageID
+        oEnv.AddDocument(New InlineDocument(oRequest))
+
+        Dim oResponse As IEnvelope = New Sender(args(0), args(1)).ProcessMsgSync(oEnv)
+        Console.WriteLine(oResponse.PrettyFormatXML(oResponse.XML))
+        Console.WriteLine("Status: " & oResponse.GetMsgStatus.ToString)
+        Return 0
+    End Function
+End Module
