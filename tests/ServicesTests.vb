@@ -66,10 +66,12 @@ Public Class ServicesTests
         Using oTrace As New TraceCapture
             Logger.LogMsg(LogDefs.eLogLevel.eLOG_INFO, "hello log")
             Logger.StartMethod()
+            Logger.EndMethod()
             Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "bad thing", "", "<x/>")
             Dim sLog As String = oTrace.Text.ToString
             Assert.Contains("<LogText>hello log</LogText>", sLog)
             Assert.Contains("<LogText>StartMethod</LogText>", sLog)
+            Assert.Contains("<LogText>EndMethod</LogText>", sLog)
             Assert.Matches("<LogText>bad thing</LogText>.*<LogXml><x/>Method: .*LogError", sLog.Replace(vbCrLf, " ").Replace(vbLf, " "))
             Assert.DoesNotContain("Exception published", sLog)
         End Using
