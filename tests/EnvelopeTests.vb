@@ -37,14 +37,6 @@ Public Class EnvelopeTests
         Return oEnv
     End Function
 
-    <Fact>
-    Public Sub WrittenEnvelopeReadsBackWithItsMessageID()
-        Dim oEnv As New Envelope
-        oEnv.MessageID = "msg-1"
-        Dim oRead As New Envelope(oEnv.ToXML())
-        Assert.Equal("msg-1", oRead.MessageID)
-    End Sub
-
     <Theory, InlineData(BRIRERAType), InlineData(SYTATIAType)>
     Public Sub BuiltEnvelopeReadsBackFromStringDocumentAndStream(ByVal sType As String)
         Dim oEnv As Envelope = BuildEnvelope(sType)

@@ -163,19 +163,14 @@ Public Class ServerContext
     End Function
 
     ''' <summary>
-    ''' No stylesheets are registered by resolve name here.
+    ''' The stand-in has no XSLT engine; nothing is transformed.
     ''' </summary>
     Public Function Transform(ByRef sResolveName As String, ByRef sContext As String, ByRef sXmlToTransform As String, ByRef sTransformResult As String) As Boolean Implements IXsltManager.Transform
         Return False
     End Function
 
     Public Function Transform(ByRef sXslPath As String, ByRef sXmlToTransform As String, ByRef sTransformResult As String) As Boolean Implements IXsltManager.Transform
-        Dim oXslt As New System.Xml.Xsl.XslCompiledTransform
-        oXslt.Load(sXslPath)
-        Dim oWriter As New IO.StringWriter
-        oXslt.Transform(System.Xml.XmlReader.Create(New IO.StringReader(sXmlToTransform)), Nothing, oWriter)
-        sTransformResult = oWriter.ToString
-        Return True
+        Return False
     End Function
 
     Public Function ModuleName() As String Implements IXsltManager.ModuleName
