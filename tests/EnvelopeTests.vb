@@ -57,6 +57,7 @@ Public Class EnvelopeTests
             Assert.True(oRead.AttachmentsExist)
         Next
         Assert.Contains("ctx", New Envelope(oEnv.ToXML()).Context)
+        Assert.Equal(oEnv.ToXML(), oEnv.ToString())
         Assert.Contains(vbLf & "  ", oEnv.PrettyFormatXML(oEnv.ToXML()))
     End Sub
 
@@ -110,12 +111,29 @@ Public Class EnvelopeTests
         Assert.Equal("HTTP:http://server/in", oEnv.ToAddress)
     End Sub
 
+    <Theory, InlineData(BRIRERAType), InlineData(SYTATIAType)>
+    Public Sub CustomParamsAreReplacedAndCleared(ByVal sType As String)
+        Dim oEnv As Envelope = BuildEnvelope(sType)
+        oEnv.SetCustomParam("Flag", "off")
+        oEnv.SetCustomParam("Billing", "Code", "43")
+        oEnv.ToAddressType = "FTP"
+        oEnv.FromAddressType = "FILE"
+        Dim oRead As New Envelope(oEnv.ToXML())
+        Assert.Equal("off", oRead.GetCustomParam("Flag"))
+        Assert.Equal("43", oRead.GetCustomParam("Billing", "Code"))
+        oRead.SwapToAndFromAddresses()
+        Assert.Equal("FILE", oRead.ToAddressType)
+        Assert.Equal("FTP", oRead.FromAddressType)
+        oRead.ClearCustomParams()
+        Assert.Equal("", oRead.GetCustomParam("Flag"))
+        Assert.DoesNotContain("Flag", oRead.ToXML())
+    End Sub
+
     <Fact>
-    Public Sub ClearCustomParamsRemovesThem()
-        Dim oEnv As Envelope = BuildEnvelope(BRIRERAType)
-        oEnv.ClearCustomParams()
-        Assert.Equal("", oEnv.GetCustomParam("Flag"))
-        Assert.Equal(0, oEnv.GetCustomParams.Count)
+    Public Sub MissingDocumentIsReportedByType()
+        Dim oEnv As New Envelope(BRIRERAType, 0)
+        Dim ex = Assert.Throws(Of Exception)(Function() oEnv.GetDocumentAsObject(GetType(Handshake.Handshake)))
+        Assert.EndsWith("details:" & GetType(Handshake.Handshake).FullName, ex.Message)
     End Sub
 
     <Fact>

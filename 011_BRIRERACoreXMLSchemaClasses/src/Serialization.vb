@@ -277,9 +277,9 @@ Namespace BRIRERAEnvelope
 
         Overloads Function GetDocumentAsObject(ByVal tDocumentName As System.Type, Optional ByVal bCopyDocument As Boolean = False) As Object Implements IEnvelope.GetDocumentAsObject
             Dim oDocIn As InlineDocument = CType(m_Envelope.GetDocument(tDocumentName.Name, bCopyDocument), InlineDocument)
-            If oDocIn Is Nothing Then
-                ' Fails with the full type name, so the caller never receives Nothing from
-                ' this overload.
+            If oDocIn Is Nothing OrElse oDocIn.GetAsXMLDocument Is Nothing Then
+                ' The provider hands back an empty document when no document matches. Fails
+                ' with the full type name, so the caller never receives Nothing from this overload.
                 Throw New Exception("There is no document in the envelope available with the following details:" & tDocumentName.FullName)
             Else
                 Return oDocIn.GetAsObject(tDocumentName, False)

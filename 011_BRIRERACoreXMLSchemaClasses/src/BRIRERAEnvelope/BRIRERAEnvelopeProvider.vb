@@ -341,6 +341,10 @@ Namespace BRIRERAEnvelope
             Return sXMLMessage
         End Function
 
+        Public Overrides Function ToString() As String
+            Return Me.ToXML
+        End Function
+
         Public Overrides Function ToXMLDocument() As System.Xml.XmlDocument
             '' This implementation should be virtual in each implemented class
             Dim oXmlDocument As New XmlDocument

@@ -509,6 +509,7 @@ Namespace SYTATIAEnvelope
         ' This method clears all existing custom params
         '-------------------------------------------------
         Overrides Sub ClearCustomParams()
+            Me.elSubject = Nothing
             Me.header.delivery.message.subject = Nothing
         End Sub
 
@@ -909,12 +910,16 @@ Namespace SYTATIAEnvelope
             '----------------------------------------------------------
             InitElSubject()
 
-            ' sParamName must be a valid XML element name, or CreateElement throws.
-            elParam = elSubject.OwnerDocument.CreateElement(sParamName)
+            ' Params are unique: an existing one gets the new value. sParamName must be a valid
+            ' XML element name, or CreateElement throws.
+            elParam = elSubject.SelectSingleNode(sParamName)
+            If elParam Is Nothing Then
+                elParam = elSubject.OwnerDocument.CreateElement(sParamName)
+                elSubject.AppendChild(elParam)
+            End If
             ' InnerXml parses the value as markup: a value containing "<" or "&" that is not
             ' well-formed throws XmlException, and well-formed markup becomes child nodes.
             elParam.InnerXml = Trim(sParamValue)
-            elSubject.AppendChild(elParam)
         End Sub
 
         '---------------------------------------------------------
@@ -954,9 +959,12 @@ Namespace SYTATIAEnvelope
                 End If
             End If
 
-            elParam = elSubject.OwnerDocument.CreateElement(sParamName)
+            elParam = elParentNode.SelectSingleNode(sParamName)
+            If elParam Is Nothing Then
+                elParam = elSubject.OwnerDocument.CreateElement(sParamName)
+                elParentNode.AppendChild(elParam)
+            End If
             elParam.InnerXml = Trim(sParamValue)
-            elParentNode.AppendChild(elParam)
         End Sub
 
 
