@@ -62,6 +62,9 @@ Public Class AdaptorTests
         oRq.Insert(-1, New Envelope)
         Assert.Equal(2, oRq.Count)
         Assert.Same(oSecond, oRq(1))
+        oRq(0) = oSecond
+        Assert.Equal(2, oRq.Count)
+        Assert.Same(oSecond, oRq(0))
         oData.XSLTPipeline.m_oHorizontal.m_oRqXMLNodeCol.Add("<x/>")
 
         oData.ClearCollections()

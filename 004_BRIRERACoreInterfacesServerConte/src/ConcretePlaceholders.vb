@@ -150,7 +150,7 @@ Public Class EnvelopeCol
             Return CType(List.Item(index), IEnvelope)
         End Get
         Set(ByVal Value As IEnvelope)
-            List.Insert(index, Value)
+            List.Item(index) = Value
         End Set
     End Property
 End Class
