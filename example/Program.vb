@@ -3,6 +3,7 @@ Imports BRIRERA.Core.XMLSchemaClasses
 Imports BRIRERA.Core.XMLSchemaClasses.BRIRERAEnvelope
 Imports BRIRERA.Core.XMLSchemaClasses.Management.CIMRetrieveLogsRQ
 Imports BRIRERA.Core.Adaptors.Transport.RequestHandlerProxy
+Imports System.Messaging
 
 ''' <summary>
 ''' Asks a BRIRERA server for the logs of the given hosts and prints its response envelope.
@@ -23,9 +24,21 @@ Module Program
         oEnv.MessageID = oRequest.MessageID
         oEnv.AddDocument(New InlineDocument(oRequest))
 
+        ' The administrator's part for a queue: Mono's RabbitMQ provider knows only the queues that
+        ' this process has created.
+        Dim bQueue As Boolean = args(1).ToUpper = "MSMQ"
+        Dim sQueue As String = args(0).Substring(args(0).IndexOf(":") + 1)
+        If bQueue AndAlso Not MessageQueue.Exists(sQueue) Then MessageQueue.Create(sQueue)
+
         Dim oResponse As IEnvelope = New Sender(args(0), args(1)).ProcessMsgSync(oEnv)
+        If oResponse Is Nothing Then
+            Console.Error.WriteLine("No response came back from " & args(0))
+            Return 1
+        End If
         Console.WriteLine(oResponse.PrettyFormatXML(oResponse.XML))
         Console.WriteLine("Status: " & oResponse.GetMsgStatus.ToString)
+        ' The queue provider's connection threads would keep the process running after Main.
+        If bQueue Then Environment.Exit(0)
         Return 0
     End Function
 End Module
