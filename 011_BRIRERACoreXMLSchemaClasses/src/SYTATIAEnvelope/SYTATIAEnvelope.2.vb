@@ -911,7 +911,7 @@ Namespace SYTATIAEnvelope
             InitElSubject()
 
             ' Params are unique: an existing one gets the new value. sParamName must be a valid
-            ' XML element name, or CreateElement throws.
+            ' XML element name, or the lookup throws.
             elParam = elSubject.SelectSingleNode(sParamName)
             If elParam Is Nothing Then
                 elParam = elSubject.OwnerDocument.CreateElement(sParamName)
