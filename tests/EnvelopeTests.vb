@@ -57,6 +57,10 @@ Public Class EnvelopeTests
             Assert.True(oRead.AttachmentsExist)
         Next
         Assert.Contains("ctx", New Envelope(oEnv.ToXML()).Context)
+        oEnv.ToAddress = "inbox"
+        oEnv.FromAddress = "outbox"
+        Assert.Equal("", oEnv.ToAddressType)
+        Assert.Equal("", oEnv.FromAddressType)
         Assert.Equal(oEnv.ToXML(), oEnv.ToString())
         Assert.Contains(vbLf & "  ", oEnv.PrettyFormatXML(oEnv.ToXML()))
     End Sub
@@ -130,6 +134,27 @@ Public Class EnvelopeTests
     End Sub
 
     <Fact>
+    Public Sub DocumentSectionIsCopiedIntoTheTarget()
+        Dim oEnv As New Envelope(SYTATIAType, 0)
+        Dim oTarget As Object = New Management.CIMRetrieveLogsRQ.CIMRetrieveLogsRQ
+        Assert.True(oEnv.CopyDocumentSection(New Management.CIMRetrieveLogsRQ.CIMRetrieveLogsRQ With {.Host = {"h1"}}, GetType(Management.CIMRetrieveLogsRQ.CIMRetrieveLogsRQ), oTarget, GetType(Management.CIMRetrieveLogsRQ.CIMRetrieveLogsRQ)))
+        Assert.Equal({"h1"}, CType(oTarget, Management.CIMRetrieveLogsRQ.CIMRetrieveLogsRQ).Host)
+    End Sub
+
+    <Fact>
+    Public Sub IndexedCollectionsReplaceTheirItems()
+        For Each oList As Object In {New Management.CIMRetrieveLogsRS.LogEntryCol, New ErrorEntryCol, New WarningEntryCol, New documentCol, New SYTATIAEnvelope.documentCol}
+            Dim tItem As Type = oList.GetType.GetProperty("Item").PropertyType
+            Dim oNew As Object = Activator.CreateInstance(tItem)
+            oList.Add(Activator.CreateInstance(tItem))
+            oList.Add(Activator.CreateInstance(tItem))
+            oList(0) = oNew
+            Assert.Equal(2, oList.Count)
+            Assert.Same(oNew, oList(0))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub MissingDocumentIsReportedByType()
         Dim oEnv As New Envelope(BRIRERAType, 0)
         Dim ex = Assert.Throws(Of Exception)(Function() oEnv.GetDocumentAsObject(GetType(Handshake.Handshake)))
@@ -191,5 +216,14 @@ Public Class EnvelopeTests
         Next
         Dim oEntry = CType(New InlineDocument(New ErrorEntry With {.Code = "C"}).GetAsObject(GetType(ErrorEntry)), ErrorEntry)
         Assert.Equal("C", oEntry.Code)
+
+        ' Copies are taken when asked for, and a later load never writes into the caller's document.
+        Dim oCopy As New InlineDocument(oDoc, True)
+        oCopy.GetAsXMLDocument(True).DocumentElement.InnerText = "changed"
+        oDoc.DocumentElement.InnerText = "w"
+        Assert.EndsWith(sXML, oCopy.GetAsString)
+        Call New InlineDocument(oDoc).SetDocument(oCopy.GetAsXMLDocument.DocumentElement)
+        Call New InlineDocument(oDoc).SetDocument(New MemoryStream(Text.Encoding.UTF8.GetBytes(sXML)))
+        Assert.Equal("w", oDoc.DocumentElement.InnerText)
     End Sub
 End Class

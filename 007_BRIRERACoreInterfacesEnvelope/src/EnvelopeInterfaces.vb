@@ -356,7 +356,7 @@ Public Interface IEnvelopeProvider
     ''' <param name="tTODoc2Type"></param>
     ''' <returns>Boolean.  Returns true on success; otheriwse false.</returns>
     ''' <remarks></remarks>
-    Function CopyDocumentSection(ByVal FromDoc1 As Object, ByVal tFromDoc1Type As System.Type, ByVal ToDoc2 As Object, ByVal tTODoc2Type As System.Type) As Boolean
+    Function CopyDocumentSection(ByVal FromDoc1 As Object, ByVal tFromDoc1Type As System.Type, ByRef ToDoc2 As Object, ByVal tTODoc2Type As System.Type) As Boolean
 
     ''' <summary>
     ''' Sets a parameter within the CustomParams filling in the blanks for the attributes last updated by and last updated date.

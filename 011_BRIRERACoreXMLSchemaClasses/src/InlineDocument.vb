@@ -41,9 +41,11 @@ Public Class InlineDocument
     End Sub
 
     ''' <summary>
-    ''' This returns the held instance, so changes the caller makes to it change this document.
+    ''' Without bCopyDocument this returns the held instance, so changes the caller makes to it
+    ''' change this document; with it, a copy.
     ''' </summary>
     Public Function GetAsXMLDocument(Optional ByVal bCopyDocument As Boolean = False) As System.Xml.XmlDocument Implements Interfaces.Envelope.IInlineDocument.GetAsXMLDocument
+        If bCopyDocument Then Return CType(m_oXMLDoc.CloneNode(True), XmlDocument)
         Return m_oXMLDoc
     End Function
 
@@ -88,13 +90,15 @@ Public Class InlineDocument
 
     Public Function SetDocument(ByVal oXMLDocument As System.Xml.XmlDocument, Optional ByVal bCopyDocument As Boolean = False) As Long Implements Interfaces.Envelope.IInlineDocument.SetDocument
 
-        ' This keeps the caller's instance. A later element or stream load writes into that same
-        ' document.
+        ' Without bCopyDocument this keeps the caller's instance; with it, a copy. A later element
+        ' or stream load goes into a new document.
+        If bCopyDocument Then oXMLDocument = CType(oXMLDocument.CloneNode(True), XmlDocument)
         m_oXMLDoc = oXMLDocument
 
     End Function
 
     Public Function SetDocument(ByVal oXMLElement As System.Xml.XmlElement, Optional ByVal bCopyDocument As Boolean = False) As Long Implements Interfaces.Envelope.IInlineDocument.SetDocument
+        m_oXMLDoc = New XmlDocument
         ' With no resolver, loading never fetches external DTDs or entities.
         m_oXMLDoc.XmlResolver = Nothing
         m_oXMLDoc.LoadXml(oXMLElement.OuterXml)
@@ -137,6 +141,7 @@ Public Class InlineDocument
 
     Public Function SetDocument(ByVal oStream As Stream, Optional ByVal bCopyDocument As Boolean = False) As Long Implements Interfaces.Envelope.IInlineDocument.SetDocument
 
+        m_oXMLDoc = New XmlDocument
         m_oXMLDoc.XmlResolver = Nothing
         m_oXMLDoc.Load(oStream)
 

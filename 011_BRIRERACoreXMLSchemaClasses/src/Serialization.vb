@@ -138,6 +138,7 @@ Public Class XMLUtil
             ' The schema is registered under its own targetNamespace, so input elements in
             ' that namespace are checked against it.
             oXmlValidator.Schemas.Add(sSchemaNamespace, myXmlSchema)
+            myXmlSchema.Close()
 
             ' Do not resolve external entities or DTDs referenced by the input; set on the
             ' wrapped reader, since Mono drops the added schema when the validator has none.
@@ -167,7 +168,7 @@ Public Class XMLUtil
             xmlDoc.LoadXml(xml)
             el = xmlDoc.GetElementsByTagName("ValidationError")
             For i = 0 To el.Count - 1
-                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "XSD ERROR - " & el(i).InnerXml, "", "")
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "XSD ERROR - " & el(i).InnerText, "", "")
             Next
             ' The whole input is logged at Debug level, so a large message produces a large
             ' log entry.
@@ -182,11 +183,11 @@ Public Class XMLUtil
         Return True
     End Function
     ''' <summary>
-    ''' Each message becomes its own ValidationError element, which is parsed back out after the
-    ''' load finishes.
+    ''' Each message becomes its own ValidationError element, escaped as text, which is parsed
+    ''' back out after the load finishes.
     ''' </summary>
     Public Sub ValidationEventHandler(ByVal sender As Object, ByVal args As System.Xml.Schema.ValidationEventArgs)
-        m_Results &= "<ValidationError>" & args.Message & "</ValidationError>"
+        m_Results &= "<ValidationError>" & EscapeXmlString(args.Message) & "</ValidationError>"
     End Sub
 End Class
 
@@ -298,7 +299,7 @@ Namespace BRIRERAEnvelope
 
         End Function
         Public Function PrettyFormatXML(ByVal sXML As String, Optional ByVal bXMLDOMParseFirst As Boolean = True) As String Implements BRIRERA.Core.Interfaces.Envelope.IEnvelope.PrettyFormatXML
-            Return m_Envelope.PrettyFormatXML(sXML)
+            Return m_Envelope.PrettyFormatXML(sXML, bXMLDOMParseFirst)
         End Function
 
         Public ReadOnly Property MessageType() As String Implements IEnvelope.MessageType
@@ -366,7 +367,7 @@ Namespace BRIRERAEnvelope
 
         Public Overrides Function CopyDocumentSection(ByVal FromDoc1 As Object, _
                                                      ByVal tFromDoc1Type As System.Type, _
-                                                     ByVal ToDoc2 As Object, _
+                                                     ByRef ToDoc2 As Object, _
                                                      ByVal tTODoc2Type As System.Type) As Boolean
             Return m_Envelope.CopyDocumentSection(FromDoc1, tFromDoc1Type, ToDoc2, tTODoc2Type)
 

@@ -63,7 +63,7 @@ Public Class LogEntryCol
 			Return CType(List.Item(index), LogEntry)
 		End Get
 		Set(ByVal Value As LogEntry)
-			List.Insert(index, Value)
+			List.Item(index) = Value
 		End Set
 	End Property
 End Class

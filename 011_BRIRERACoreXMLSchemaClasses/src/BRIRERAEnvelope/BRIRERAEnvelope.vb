@@ -173,12 +173,12 @@ Namespace BRIRERAEnvelope
         End Property
 
         ''' <summary>
-        ''' The result comes from a new Envelope round-tripped through its own XML text.
+        ''' The result is a new Envelope read from this envelope's XML text.
         ''' </summary>
         Public Overridable Function Clone() As Object Implements IEnvelopeProvider.Clone
             Dim sXML As String
             Dim oEnvR As New Envelope
-            sXML = oEnvR.ToXML
+            sXML = Me.ToXML
             oEnvR.FromXML(sXML)
 
 
@@ -315,7 +315,7 @@ Namespace BRIRERAEnvelope
             End Set
         End Property
 
-        Public Overridable Function CopyDocumentSection(ByVal FromDoc1 As Object, ByVal tFromDoc1Type As Type, ByVal ToDoc2 As Object, ByVal tTODoc2Type As Type) As Boolean Implements IEnvelopeProvider.CopyDocumentSection
+        Public Overridable Function CopyDocumentSection(ByVal FromDoc1 As Object, ByVal tFromDoc1Type As Type, ByRef ToDoc2 As Object, ByVal tTODoc2Type As Type) As Boolean Implements IEnvelopeProvider.CopyDocumentSection
 
             Return m_Envelope.CopyDocumentSection(FromDoc1, tFromDoc1Type, ToDoc2, tTODoc2Type)
 
@@ -523,14 +523,19 @@ Namespace BRIRERAEnvelope
         End Function
 
         ''' <summary>
-        ''' The buffer is sized from Length, so the stream must support Length. Reading starts at
-        ''' the current position. The bytes are decoded as UTF-8 to match ToStream. An empty stream
-        ''' gives a zero-length buffer, and FromXML receives "".
+        ''' The buffer is sized from Length less Position, so the stream must support both. Reading
+        ''' starts at the current position and goes on until the buffer is full or the stream ends.
+        ''' The bytes are decoded as UTF-8 to match ToStream. An empty stream gives a zero-length
+        ''' buffer, and FromXML receives "".
         ''' </summary>
         Public Overridable Sub FromStream(ByVal oStream As System.IO.Stream) Implements IEnvelopeProvider.FromStream
-            Dim bytes(oStream.Length - 1) As Byte
+            Dim bytes(oStream.Length - oStream.Position - 1) As Byte
             Dim mystring As String
-            oStream.Read(bytes, 0, oStream.Length)
+            Dim iRead, iCount As Integer
+            Do
+                iCount = oStream.Read(bytes, iRead, bytes.Length - iRead)
+                iRead += iCount
+            Loop While iCount > 0 AndAlso iRead < bytes.Length
             Dim enc As System.Text.Encoding
             enc = System.Text.Encoding.UTF8
             mystring = System.Text.Encoding.UTF8.GetString(bytes)

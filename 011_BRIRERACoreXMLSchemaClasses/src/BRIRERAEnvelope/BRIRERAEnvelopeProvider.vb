@@ -113,11 +113,12 @@ Namespace BRIRERAEnvelope
                     Return ""
                 Else
                     If Me.header.delivery.to.addressType = "" Then
-                        If Me.header.delivery.to.address = "" Then
+                        If InStr(Me.header.delivery.to.address, ":") = 0 Then
                             Return ""
                         Else
                             ' The address type defaults to the text before the first colon of the
-                            ' address. Example: "mq:QUEUE1" gives "mq".
+                            ' address. Example: "mq:QUEUE1" gives "mq"; an address without a colon
+                            ' has no type.
                             Return Me.header.delivery.to.address.Substring(0, Me.header.delivery.to.address.IndexOf(":"))
                         End If
                     Else
@@ -171,7 +172,7 @@ Namespace BRIRERAEnvelope
                     Return ""
                 Else
                     If Me.header.delivery.from.addressType = "" Then
-                        If Me.header.delivery.from.address = "" Then
+                        If InStr(Me.header.delivery.from.address, ":") = 0 Then
                             Return ""
                         Else
                             Return Me.header.delivery.from.address.Substring(0, Me.header.delivery.from.address.IndexOf(":"))
@@ -293,7 +294,7 @@ Namespace BRIRERAEnvelope
                 If Me.header.delivery Is Nothing Then
                     Return ""
                 End If
-                If Me.header.delivery.message Is Nothing Then
+                If Me.header.delivery.callSynchronizationType Is Nothing Then
                     Return ""
                 Else
                     Return Me.header.delivery.callSynchronizationType
@@ -511,7 +512,7 @@ Namespace BRIRERAEnvelope
                 End If
             Next
 
-            ''' Add the original node to the Document collection. This overrides any previous document at the index lDocumentIndex.
+            ''' Add the original node to the Document collection. It goes before any previous document at the index lDocumentIndex.
             If lDocumentIndex <> -1 Then
                 ' An index equal to the count is allowed and inserts at the end. Anything larger
                 ' is rejected with -1 and nothing is added. List.Insert shifts later body
@@ -531,7 +532,7 @@ Namespace BRIRERAEnvelope
                     Me.header.manifest.document = New documentCol
                 End If
 
-                Me.header.manifest.document(lDocumentIndex) = New document
+                Me.header.manifest.document.Insert(lDocumentIndex, New document)
                 '' Still need to add this to pick up the document name for letter messaging
                 '' this is an example of having to de serialize to get the correct namespace and node name
                 Me.header.manifest.document(lDocumentIndex).description = oXmlDocumentToAdd.DocumentElement.NamespaceURI
@@ -554,7 +555,7 @@ Namespace BRIRERAEnvelope
                 ' On this path the new document takes position m_lNumDocs in both body and
                 ' manifest. Example: with 2 documents it lands at index 2, the count becomes 3,
                 ' and 2 is returned.
-                Me.header.manifest.document(m_lNumDocs) = New document
+                Me.header.manifest.document.Add(New document)
                 '' Still need to add this to pick up the document name for letter messaging
                 '' this is an example of having to de serialize to get the correct namespace and node name
                 Me.header.manifest.document(m_lNumDocs).description = oXmlDocumentToAdd.DocumentElement.NamespaceURI
@@ -832,6 +833,7 @@ Namespace BRIRERAEnvelope
             End With
             '' add attachmetn object to collection
             Me.header.manifest.attachment.Add(oAttachment)
+            lReturn = Me.header.manifest.attachment.Count - 1
 
             Return lReturn
         End Function

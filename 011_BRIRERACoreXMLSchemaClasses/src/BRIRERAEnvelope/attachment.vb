@@ -99,7 +99,7 @@ End Class
             End Get
 
             Set(ByVal Value As document)
-                MyBase.List.Insert(index, Value)
+                MyBase.List.Item(index) = Value
             End Set
         End Property
 

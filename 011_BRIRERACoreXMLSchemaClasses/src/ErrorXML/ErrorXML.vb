@@ -37,7 +37,7 @@ Namespace ErrorXML
                 Return CType(MyBase.List(index), ErrorEntry)
             End Get
             Set(ByVal Value As ErrorEntry)
-                MyBase.List.Insert(index, Value)
+                MyBase.List.Item(index) = Value
             End Set
         End Property
     End Class
@@ -58,7 +58,7 @@ Namespace ErrorXML
                 Return CType(MyBase.List(index), WarningEntry)
             End Get
             Set(ByVal Value As WarningEntry)
-                MyBase.List.Insert(index, Value)
+                MyBase.List.Item(index) = Value
             End Set
         End Property
     End Class

@@ -360,7 +360,7 @@ Namespace SYTATIAEnvelope
             '---------------------------------------------------------
 
             Me.lNumDocs = Me.lNumDocs + 1
-            Me.header.manifest.document(Me.lNumDocs - 1) = New document
+            Me.header.manifest.document.Add(New document)
             ' The manifest records the root's namespace URI as description and its name as name.
             ' Lookups by name, and GetMsgStatus looking for "ErrorXML", match against name.
             Me.header.manifest.document(Me.lNumDocs - 1).description = nodeDE.NamespaceURI
@@ -418,7 +418,7 @@ Namespace SYTATIAEnvelope
             Me.header.manifest.document(lDocumentIndex).description = nodeDE.NamespaceURI
             Me.header.manifest.document(lDocumentIndex).name = nodeDE.Name
 
-            Return Me.lNumDocs - 1  'Zero based
+            Return lDocumentIndex  'Zero based
         End Function
 
         '---------------------------------------------------------
@@ -488,6 +488,7 @@ Namespace SYTATIAEnvelope
             ' Only the manifest entry is recorded; the file at sAttachmentPath is not read or
             ' copied.
             Me.header.manifest.attachment.Add(oAttachment)
+            Return Me.header.manifest.attachment.Count - 1
         End Function
 
         '-------------------------------------------------
@@ -720,7 +721,7 @@ Namespace SYTATIAEnvelope
         ' Can be used to return a document from within the 
         ' toEnvelope and copy it to the toEnvelope passed in.
         '-------------------------------------------------------
-        Overrides Function CopyDocumentSection(ByVal FromDoc1 As Object, ByVal tFromDoc1Type As System.Type, ByVal ToDoc2 As Object, ByVal tTODoc2Type As System.Type) As Boolean
+        Overrides Function CopyDocumentSection(ByVal FromDoc1 As Object, ByVal tFromDoc1Type As System.Type, ByRef ToDoc2 As Object, ByVal tTODoc2Type As System.Type) As Boolean
             Dim oEnv As SYTATIAEnvelope = New SYTATIAEnvelope
             Dim oFromDoc As XmlElement
             Dim oToDoc As XmlElement
@@ -733,8 +734,8 @@ Namespace SYTATIAEnvelope
             ' Basically first one is the FromDoc and the second one is the ToDoc
             '---------------------------------------------------------------------------
 
-            oEnv.AddDocument(FromDoc1)
-            oEnv.AddDocument(ToDoc2)
+            oEnv.AddDocument(New InlineDocument(FromDoc1))
+            oEnv.AddDocument(New InlineDocument(ToDoc2))
             ' The envelope is new, so index 0 is the first document added and index 1 the second,
             ' whatever their names.
             oFromDoc = oEnv.GetDocumentInternal(0, True)
@@ -769,6 +770,7 @@ Namespace SYTATIAEnvelope
             ' then that is what is going to happen.
             '======================================================================
             ToDoc2 = Me.DeSerialize(strNew, tTODoc2Type)
+            Return True
 
         End Function
 
@@ -917,9 +919,8 @@ Namespace SYTATIAEnvelope
                 elParam = elSubject.OwnerDocument.CreateElement(sParamName)
                 elSubject.AppendChild(elParam)
             End If
-            ' InnerXml parses the value as markup: a value containing "<" or "&" that is not
-            ' well-formed throws XmlException, and well-formed markup becomes child nodes.
-            elParam.InnerXml = Trim(sParamValue)
+            ' The value is stored as text, so "<" and "&" are escaped in the XML.
+            elParam.InnerText = Trim(sParamValue)
         End Sub
 
         '---------------------------------------------------------
@@ -964,7 +965,7 @@ Namespace SYTATIAEnvelope
                 elParam = elSubject.OwnerDocument.CreateElement(sParamName)
                 elParentNode.AppendChild(elParam)
             End If
-            elParam.InnerXml = Trim(sParamValue)
+            elParam.InnerText = Trim(sParamValue)
         End Sub
 
 
@@ -983,9 +984,9 @@ Namespace SYTATIAEnvelope
                     Return ""
                 End If
 
-                ' InnerXml returns markup, so characters escaped on write come back escaped, for
-                ' example & as &amp;.
-                Return Trim((oNode.InnerXml))
+                ' InnerText returns the text with characters escaped on write restored, for
+                ' example &amp; as &.
+                Return Trim((oNode.InnerText))
             Catch e As Exception
                 ExceptionManagement.ExceptionManager.Publish(e)
                 Return ""
@@ -1005,7 +1006,7 @@ Namespace SYTATIAEnvelope
                 If oNode Is Nothing Then
                     Return ""
                 End If
-                Return Trim((oNode.InnerXml))
+                Return Trim((oNode.InnerText))
             Catch e As Exception
                 ExceptionManagement.ExceptionManager.Publish(e)
                 Return ""
@@ -1126,7 +1127,7 @@ Namespace SYTATIAEnvelope
         ' it.  It just populates it.  This param must be set in the method call
         '-----------------------------------------------------------------------
 
-        Protected Function GetDocumentInternal(ByVal sDocumentName As String, ByVal bGetDocAsElement As Boolean, Optional ByVal lDocIndex As Long = 0, Optional ByVal lReturnedDocIndex As Long = -1) As System.Xml.XmlElement
+        Protected Function GetDocumentInternal(ByVal sDocumentName As String, ByVal bGetDocAsElement As Boolean, Optional ByVal lDocIndex As Long = 0, Optional ByRef lReturnedDocIndex As Long = -1) As System.Xml.XmlElement
             Dim oElement As System.Xml.XmlElement
             Dim eStatus As eEnvelopeStatus = eEnvelopeStatus.eSuccess
 
@@ -1431,13 +1432,13 @@ Namespace SYTATIAEnvelope
             Get
                 Dim sTemp As String = Me.GetCustomParam("BRIRERACore", "ToAddressTransportType")
                 If sTemp = "" Then
-                    ' In VB a Nothing address equals "", so an unset address gives "".
-                    If Me.header.delivery.to.address = "" Then
+                    ' InStr gives 0 for a Nothing address, so an unset address gives "".
+                    If InStr(Me.header.delivery.to.address, ":") = 0 Then
                         sTemp = ""
                     Else
                         ' Without an explicit ToAddressTransportType, the type is the address text
                         ' before the first colon: "FTP:host/in" gives "FTP". An address with no
-                        ' colon makes IndexOf return -1, and Substring throws.
+                        ' colon has no type.
                         sTemp = Me.header.delivery.to.address.Substring(0, Me.header.delivery.to.address.IndexOf(":"))
                     End If
                 End If
@@ -1455,11 +1456,11 @@ Namespace SYTATIAEnvelope
             Get
                 Dim sTemp As String = Me.GetCustomParam("BRIRERACore", "FromAddressTransportType")
                 If sTemp = "" Then
-                    If Me.header.delivery.from.address = "" Then
+                    If InStr(Me.header.delivery.from.address, ":") = 0 Then
                         sTemp = ""
                     Else
                         ' Same derivation as ToAddressType: the text before the first colon, and
-                        ' an address with no colon throws.
+                        ' an address with no colon has no type.
                         sTemp = Me.header.delivery.from.address.Substring(0, Me.header.delivery.from.address.IndexOf(":"))
                     End If
                 End If

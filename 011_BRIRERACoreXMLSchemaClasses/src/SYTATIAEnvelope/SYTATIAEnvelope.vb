@@ -105,7 +105,7 @@ Namespace SYTATIAEnvelope
             End Get
 
             Set(ByVal Value As document)
-                MyBase.List.Insert(index, Value)
+                MyBase.List.Item(index) = Value
             End Set
         End Property
 
