@@ -30,11 +30,13 @@ Module Program
         Dim sQueue As String = args(0).Substring(args(0).IndexOf(":") + 1)
         If bQueue AndAlso Not MessageQueue.Exists(sQueue) Then MessageQueue.Create(sQueue)
 
-        Dim oResponse As IEnvelope = New Sender(args(0), args(1)).ProcessMsgSync(oEnv)
-        If oResponse Is Nothing Then
-            Console.Error.WriteLine("No response came back from " & args(0))
+        Dim oResponse As IEnvelope
+        Try
+            oResponse = New Sender(args(0), args(1)).ProcessMsgSync(oEnv)
+        Catch ex As Exception
+            Console.Error.WriteLine("No response came back from " & args(0) & ": " & ex.Message)
             Return 1
-        End If
+        End Try
         Console.WriteLine(oResponse.PrettyFormatXML(oResponse.XML))
         Console.WriteLine("Status: " & oResponse.GetMsgStatus.ToString)
         ' The queue provider's connection threads would keep the process running after Main.

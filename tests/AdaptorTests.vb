@@ -1,4 +1,5 @@
 Imports BRIRERA.Core.Services
+Imports BRIRERA.Core.Interfaces.Logging
 Imports BRIRERA.Core.Interfaces.ServerContext
 Imports BRIRERA.Core.XMLSchemaClasses.BRIRERAEnvelope
 Imports BRIRERA.Adaptors.Application
@@ -43,6 +44,10 @@ Public Class AdaptorTests
         Dim oServiced As New ServicedOrderAdaptor
         Assert.Same(oContext, oServiced.GetContext())
         Assert.Same(ContextManager.getContextManager(), ContextManager.getContextManager(False))
+        Using oTrace As New TraceCapture
+            Logger.LogMsg(LogDefs.eLogLevel.eLOG_WARNING, "adaptor entry")
+            Assert.Contains("<LogText>adaptor entry</LogText>", oTrace.Text.ToString)
+        End Using
 
         ContextManager.getContextManager().RemoveContext(Threading.Thread.CurrentThread.ManagedThreadId.ToString)
         Assert.Same(oContext, oAdaptor.GetContext())

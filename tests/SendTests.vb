@@ -67,6 +67,8 @@ Public Class SendTests
         Dim sXMLrs As String = ""
         Call New Sender().ProcessMsgSync(oEnv.XML, sXMLrs)
         Assert.Equal(1L, New Envelope(sXMLrs).DocumentCount)
+
+        Assert.ThrowsAny(Of Net.WebException)(Function() New Sender("http://127.0.0.1:18099/", "HTTP").ProcessMsgSync(Request("")))
     End Sub
 
     <Fact>
@@ -83,6 +85,16 @@ Public Class SendTests
         Assert.Equal(New Byte() {7, 8, 9}, IO.File.ReadAllBytes(sReceived))
 
         Call New Sender().ProcessMsgAsync(Request(m_sUrl & "BRIRERASoapXmlDocTransport.asmx", "SOAP"))
+
+        ' A call that fails after the send has returned is published when it completes.
+        Using oTrace As New TraceCapture
+            Threading.Tasks.Task.Run(Sub() Call New Sender().ProcessMsgAsync(Request("http://127.0.0.1:18099/BRIRERASoapXmlDocTransport.asmx", "SOAP"))).Wait()
+            Dim dtEnd As Date = Now.AddSeconds(20)
+            Do Until oTrace.Text.ToString.Contains("Exception published: System.Net.WebException") OrElse Now > dtEnd
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.Contains("Exception published: System.Net.WebException", oTrace.Text.ToString)
+        End Using
     End Sub
 
     <Fact>
@@ -95,9 +107,11 @@ Public Class SendTests
     End Sub
 
     ' The queue jobs run in a domain of their own: unloading it ends the RabbitMQ connection threads.
+    ' This one is configured for the MSMQ transport.
     <Fact>
     Public Sub QueueSenderAcksAQueuedEnvelopeAndNacksAMissingQueue()
-        Assert.True(Host.RunWithAppSettings("", AddressOf QueueSenderJob))
+        Dim sConfig As String = File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        Assert.True(Host.RunWithAppSettings("", AddressOf QueueSenderJob, sConfig.Replace("""Transport"" value=""HTTP""", """Transport"" value=""MSMQ""")))
     End Sub
 
     Public Shared Function QueueSenderJob() As Boolean
@@ -106,6 +120,12 @@ Public Class SendTests
         Dim oAck = CType(New Sender().ProcessMsgSync(oEnv).GetDocumentAsObject(GetType(Handshake.Handshake)), Handshake.Handshake)
         Assert.Equal(Handshake.Value.Succeeded, oAck.Ack.Details.Value)
         Assert.Contains(oEnv.MessageID, New Messaging().GetNextMsgFromQueue(sQueue))
+
+        ' A queue path has no type of its own, so the configured transport carries it.
+        Dim oUntyped As Envelope = Request(sQueue)
+        oAck = CType(New Sender().ProcessMsgSync(oUntyped).GetDocumentAsObject(GetType(Handshake.Handshake)), Handshake.Handshake)
+        Assert.Equal(Handshake.Value.Succeeded, oAck.Ack.Details.Value)
+        Assert.Contains(oUntyped.MessageID, New Messaging().GetNextMsgFromQueue(sQueue))
 
         Dim oNack = CType(New Sender().ProcessMsgSync(Request("MSMQ:.\private$\brirera_missing")).GetDocumentAsObject(GetType(Handshake.Handshake)), Handshake.Handshake)
         Assert.Equal(Handshake.Value.Failed, oNack.Nack.Details.Value)

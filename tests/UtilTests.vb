@@ -25,6 +25,8 @@ Public Class UtilTests
         Dim sPath As String = Path.GetTempFileName()
         oFile.Write(sPath, "plain text")
         Assert.Equal("plain text", oFile.Read(sPath))
+        oFile.Write(sPath, "café ünï")
+        Assert.Equal("café ünï", oFile.Read(sPath))
 
         Dim baData() As Byte = {1, 2, 3, 250}
         oFile.WriteBinary(sPath, baData)
@@ -33,13 +35,13 @@ Public Class UtilTests
         Assert.Equal(baData, baRead)
 
         IO.File.WriteAllText(sPath, "wide", Encoding.Unicode)
-        Assert.Equal(ChrW(&HFEFF) & "wide", oFile.Read(sPath))
+        Assert.Equal("wide", oFile.Read(sPath))
         IO.File.WriteAllBytes(sPath, New Byte() {})
         Assert.Equal("", oFile.Read(sPath))
 
         Assert.Same(Encoding.BigEndianUnicode, oFile.GetEncodingType(New Byte() {&HFE, &HFF}))
         Assert.Same(Encoding.UTF8, oFile.GetEncodingType(New Byte() {&HEF, &HBB, &HBF}))
-        Assert.Same(Encoding.ASCII, oFile.GetEncodingType(New Byte() {&HEF, &HBB}))
+        Assert.Equal("utf-8", oFile.GetEncodingType(New Byte() {&HEF, &HBB}).WebName)
         Assert.Null(oFile.GetEncodingType(New Byte() {65}))
     End Sub
 
@@ -48,6 +50,8 @@ Public Class UtilTests
         Assert.Equal("x", Utils.TrimStr("--x--", "-"))
         Assert.Equal("x--", Utils.LTrimStr("--x--", "-"))
         Assert.Equal("--x", Utils.RTrimStr("--x--", "-"))
+        Assert.Equal("x", Utils.LTrimStr("ababx", "ab"))
+        Assert.Equal("x", Utils.RTrimStr("xabab", "ab"))
         Assert.Equal("a&lt;b &amp; c", Utils.EscapeXmlString("a<b & c"))
         Assert.Equal(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "a.xml"), Utils.ExpandRelativePath(Path.Combine("conf", "..", "a.xml")))
         Assert.Equal("/abs/a.xml", Utils.ExpandRelativePath("/abs/a.xml"))

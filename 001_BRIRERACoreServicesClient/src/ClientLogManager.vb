@@ -87,9 +87,9 @@ Public Class ClientLogManager
             Dim oEventLog As System.Diagnostics.EventLog
             oEventLog = New System.Diagnostics.EventLog
             oEventLog.Source = "BRIRERA.NET ClientLogManager"
-            ' FATAL, INFO and ERROR all go in as Error entries and WARN as Warning; any other
-            ' level takes the default Information type.
-            If oLog.eLoglevel = eLogLevel.eLOG_FATAL Or oLog.eLoglevel = eLogLevel.eLOG_INFO Or oLog.eLoglevel = eLogLevel.eLOG_ERROR Then
+            ' FATAL and ERROR go in as Error entries and WARN as Warning; any other level,
+            ' INFO among them, takes the default Information type.
+            If oLog.eLoglevel = eLogLevel.eLOG_FATAL Or oLog.eLoglevel = eLogLevel.eLOG_ERROR Then
                 System.Diagnostics.EventLog.WriteEntry("BRIRERA.NET ClientLogManager", oLog.ToString, System.Diagnostics.EventLogEntryType.Error)
             ElseIf oLog.eLoglevel = eLogLevel.eLOG_WARNING Then
                 System.Diagnostics.EventLog.WriteEntry("BRIRERA.NET ClientLogManager", oLog.ToString, System.Diagnostics.EventLogEntryType.Warning)

@@ -71,8 +71,7 @@ Public Class HTTPSender
     End Sub
 
     ''' <summary>
-    ''' On any failure the exception is published and the function falls through, returning
-    ''' Nothing.
+    ''' On any failure the exception is published and rethrown to the caller.
     ''' </summary>
     Public Overrides Function ProcessMsgSync(ByVal oEnv As BRIRERA.Core.Interfaces.Envelope.IEnvelope) As BRIRERA.Core.Interfaces.Envelope.IEnvelope
         Dim oHTTP As BRIRERA.Core.HTTPClient.XMLHttpRequest
@@ -103,6 +102,7 @@ Public Class HTTPSender
             Return oEnvRes
         Catch ex As Exception
             Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(ex)
+            Throw
         Finally
             oHTTP.Dispose()
         End Try

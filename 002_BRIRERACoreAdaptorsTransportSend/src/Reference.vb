@@ -253,13 +253,18 @@ Public Class BRIRERASoapXmlDocTransportWse3Sender
         m_oAttMgr.SendAttachments(oBRIRERAMsg, oEnv, m_oContext)
         Dim oTimer As New BRIRERA.Core.Util.Timer()
         ' InvokeAsync returns at once, so this duration covers only starting the call, not the
-        ' round trip.
+        ' round trip. A failed call is published when it completes.
+        AddHandler oSoapClient.ProcessMsgSyncCompleted, AddressOf OnProcessMsgSyncCompleted
         oTimer.StartTimer()
         oSoapClient.ProcessMsgSyncAsync(oBRIRERAMsg)
         oTimer.StopTimer()
         Dim oContext As Services.BaseContext _
                         = MyBase.GetBaseContext()
         oContext.m_sExecutionTime = oTimer.Duration
+    End Sub
+
+    Private Sub OnProcessMsgSyncCompleted(ByVal sender As Object, ByVal e As ProcessMsgSyncCompletedEventArgs)
+        If e.Error IsNot Nothing Then Microsoft.ApplicationBlocks.ExceptionManagement.ExceptionManager.Publish(e.Error)
     End Sub
 
 

@@ -34,26 +34,30 @@ Public Class ContextManager
     ''' throws.
     ''' </summary>
     Public Shared Function getContextManager(Optional ByVal bServerContextManager As Boolean = False) As ContextManager
-        If bSingletonAlreadyCreated = False Then
-            GetConfigData()
-            If bServerContextManager = True Or m_bIsServerContextmanager = True Then
-                ' Once set, the flag stays set, so it also selects the server implementation for
-                ' any later creation.
-                m_bIsServerContextmanager = True
-                SyncLock GetType(ContextManager)
-                    ' False means AssemblyPath is used as expanded and is not joined to the
-                    ' application base folder.
-                    sm_oContextManager = CType(BRIRERAClassFactory.CreateObjectByStringName(m_oCfgData.ContextManager.ServerContextManagerObjectImplementation.ObjectName, BRIRERA.Core.Util.Utils.ExpandRelativePath(m_oCfgData.ContextManager.ServerContextManagerObjectImplementation.AssemblyPath, ""), False), IContext)
-                End SyncLock
-            Else
-                SyncLock GetType(ContextManager)
-                    sm_oContextManager = CType(BRIRERAClassFactory.CreateObjectByStringName(m_oCfgData.ContextManager.ClientContextManagerObjectImplementation.ObjectName, BRIRERA.Core.Util.Utils.ExpandRelativePath(m_oCfgData.ContextManager.ClientContextManagerObjectImplementation.AssemblyPath, ""), False), IContext)
-                End SyncLock
+        ' The flag is read and set under the lock, so two threads starting together get one
+        ' instance. The lock is re-entrant, so the inner SyncLocks do not block.
+        SyncLock GetType(ContextManager)
+            If bSingletonAlreadyCreated = False Then
+                GetConfigData()
+                If bServerContextManager = True Or m_bIsServerContextmanager = True Then
+                    ' Once set, the flag stays set, so it also selects the server implementation for
+                    ' any later creation.
+                    m_bIsServerContextmanager = True
+                    SyncLock GetType(ContextManager)
+                        ' False means AssemblyPath is used as expanded and is not joined to the
+                        ' application base folder.
+                        sm_oContextManager = CType(BRIRERAClassFactory.CreateObjectByStringName(m_oCfgData.ContextManager.ServerContextManagerObjectImplementation.ObjectName, BRIRERA.Core.Util.Utils.ExpandRelativePath(m_oCfgData.ContextManager.ServerContextManagerObjectImplementation.AssemblyPath, ""), False), IContext)
+                    End SyncLock
+                Else
+                    SyncLock GetType(ContextManager)
+                        sm_oContextManager = CType(BRIRERAClassFactory.CreateObjectByStringName(m_oCfgData.ContextManager.ClientContextManagerObjectImplementation.ObjectName, BRIRERA.Core.Util.Utils.ExpandRelativePath(m_oCfgData.ContextManager.ClientContextManagerObjectImplementation.AssemblyPath, ""), False), IContext)
+                    End SyncLock
+                End If
+                bSingletonAlreadyCreated = True
+                Return CType(sm_oContextManager, ContextManager)
             End If
-            bSingletonAlreadyCreated = True
             Return CType(sm_oContextManager, ContextManager)
-        End If
-        Return CType(sm_oContextManager, ContextManager)
+        End SyncLock
     End Function
 
     ''' <summary>

@@ -73,6 +73,9 @@ Public Class LogManager
                 GetSourceCodeDetails(.sSourceCodeMethodDetails, .sSourceCodeLocationDetails)
             End With
 
+            ' The entry goes to the trace listeners.
+            System.Diagnostics.Trace.WriteLine(oDetail.ToString)
+
         Catch ex As Exception
             ' Failures are published and swallowed, so logging never throws to the caller.
             ExceptionManager.Publish(ex)

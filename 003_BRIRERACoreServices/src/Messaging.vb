@@ -14,8 +14,8 @@ Imports System.Messaging
 Public Class Messaging
 
     ''' <summary>
-    ''' Set after the first AddMsgToQueueQLeaveOpen call; later calls reuse m_mq and ignore their
-    ''' sQPath.
+    ''' Set after the first AddMsgToQueueQLeaveOpen call that opens its queue; later calls reuse m_mq
+    ''' and ignore their sQPath.
     ''' </summary>
     Dim m_bLogQInit As Boolean = False
     Dim m_mq As MessageQueue
@@ -135,8 +135,9 @@ Public Class Messaging
         If Not m_bLogQInit Then
             ' The positional True, True are bExpress and bLeaveQOpen, so the returned queue stays
             ' open for later sends.
-            m_mq = AddMsgToQueue(sQPath, sMsg, "BRIRERA.Util", True, True)
-            m_bLogQInit = True
+            m_mq = AddMsgToQueue(sQPath, sMsg, sMsgLabel, True, True)
+            ' A failed first send returns Nothing, so the next call tries to open the queue again.
+            m_bLogQInit = m_mq IsNot Nothing
 
         Else
             m_mq.Send(sMsg, sMsgLabel)
@@ -164,10 +165,14 @@ Public Class Messaging
 
             Catch ex As MessageQueueException
 
-                ' Send failures return Nothing without logging or publishing.
+                ' Send failures are logged, the queue is closed and Nothing is returned.
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex.ToString)
+                mqQ.Close()
                 Return Nothing
             Catch ex2 As InvalidOperationException
 
+                Logger.LogError(LogDefs.eLogLevel.eLOG_ERROR, "QueuePath=" & sQPath & " ." & ex2.ToString)
+                mqQ.Close()
                 Return Nothing
             End Try
         Catch ex As Exception

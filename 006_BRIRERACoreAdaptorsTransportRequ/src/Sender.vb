@@ -100,7 +100,7 @@ Public Class Sender
 
             'why would you want to continue processing the envelope at this point, what if the transport type in the
             'envelope or web.config is null???........ 
-            If oEnvRq.ToAddress <> "" Then Exit Sub
+            If oEnvRq.ToAddress <> "" And oEnvRq.ToAddressType <> "" Then Exit Sub
 
             If oEnvRq.ToAddressType = "" Then
                 oEnvRq.ToAddressType = System.Configuration.ConfigurationManager.AppSettings(C_sConfiguredClientTransport)

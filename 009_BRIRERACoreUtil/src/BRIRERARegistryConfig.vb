@@ -3,7 +3,7 @@ Imports System
 
 ''' <summary>
 ''' Every call opens the subkey again under HKEY_LOCAL_MACHINE. If the subkey is missing,
-''' OpenSubKey returns Nothing and the chained call then throws NullReferenceException.
+''' OpenSubKey returns Nothing and the call on the key then throws NullReferenceException.
 ''' </summary>
 Public Class BRIRERARegistryConfig
     'Reads a string value from registry key with section;
@@ -34,9 +34,11 @@ Public Class BRIRERARegistryConfig
     End Function
 
     Public Shared Function Read(ByVal Section As String, ByVal Path As String, ByVal Entry As String) As String
-        ' The key is opened read-only. A missing value gives GetValue Nothing, and CStr turns
-        ' that into "".
-        Return CStr(Registry.LocalMachine.OpenSubKey(Path, False).GetValue(Entry))
+        ' The key is opened read-only and closed again. A missing value gives GetValue Nothing, and
+        ' CStr turns that into "".
+        Using oKey As RegistryKey = Registry.LocalMachine.OpenSubKey(Path, False)
+            Return CStr(oKey.GetValue(Entry))
+        End Using
     End Function
 
     'Writes a string value to a registry key with section;
@@ -51,20 +53,23 @@ Public Class BRIRERARegistryConfig
     Public Shared Sub Write(ByVal Section As String, ByVal Path As String, ByVal Entry As String, ByVal Value As Object, ByVal EntryType As eRegType)
         Dim iData As Integer
         Dim sData As String
-        Select Case EntryType
-            Case eRegType.eDWord
-                iData = 0
-                iData = CInt(Value)
-                Registry.LocalMachine.OpenSubKey(Path, True).SetValue(Entry, iData)
-            Case eRegType.eString, eRegType.eStringExpand
-                sData = ""
-                sData = CStr(Value)
-                Registry.LocalMachine.OpenSubKey(Path, True).SetValue(Entry, sData)
-            Case eRegType.eBoolean
-                iData = 0
-                If Value = False Then iData = 0 Else iData = 1
-                Registry.LocalMachine.OpenSubKey(Path, True).SetValue(Entry, iData)
-        End Select
+        ' The writable key is closed again once the value is set.
+        Using oKey As RegistryKey = Registry.LocalMachine.OpenSubKey(Path, True)
+            Select Case EntryType
+                Case eRegType.eDWord
+                    iData = 0
+                    iData = CInt(Value)
+                    oKey.SetValue(Entry, iData)
+                Case eRegType.eString, eRegType.eStringExpand
+                    sData = ""
+                    sData = CStr(Value)
+                    oKey.SetValue(Entry, sData)
+                Case eRegType.eBoolean
+                    iData = 0
+                    If Value = False Then iData = 0 Else iData = 1
+                    oKey.SetValue(Entry, iData)
+            End Select
+        End Using
     End Sub
 End Class
 

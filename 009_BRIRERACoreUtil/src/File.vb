@@ -26,8 +26,12 @@ Public Class File
         ' FileMode.Create truncates an existing file or creates a new one, so any earlier
         ' content is replaced.
         Dim stream As New FileStream(sFilePath, FileMode.Create)
-        stream.Write(baData, 0, baData.Length)
-        stream.Close()
+        Try
+            stream.Write(baData, 0, baData.Length)
+        Finally
+            stream.Close()
+        End Try
+        Return True
 
     End Function
 
@@ -47,18 +51,19 @@ Public Class File
         Dim lNumberOfBytesRead As Long
         'Create a file stream to read the file
         Dim stream As New FileStream(sFilePath, FileMode.Open, FileAccess.Read)
+        Try
+            'Create a fileinfo object to get the size of the file
+            Dim fileinfo As New FileInfo(sFilePath)
 
-        'Create a fileinfo object to get the size of the file
-        Dim fileinfo As New FileInfo(sFilePath)
+            'Resize the Array
+            ReDim badata(CInt(fileinfo.Length - 1))
 
-        'Resize the Array
-        ReDim badata(CInt(fileinfo.Length - 1))
-
-        'Read the file data
-        lNumberOfBytesRead = stream.Read(badata, 0, CInt(fileinfo.Length))
-
-        'CLose the stream
-        stream.Close()
+            'Read the file data
+            lNumberOfBytesRead = stream.Read(badata, 0, CInt(fileinfo.Length))
+        Finally
+            'CLose the stream
+            stream.Close()
+        End Try
 
         'Return the number of bytes read
         Return lNumberOfBytesRead
@@ -77,11 +82,15 @@ Public Class File
         Dim baData() As Byte
         Dim stream As New FileStream(sFilePath, FileMode.Create)
         ' GetBytes writes no byte order mark, so when Read loads this file it takes the no-BOM
-        ' path and decodes as ASCII.
+        ' path and decodes as UTF-8.
         Dim encoder As Encoding = Encoding.UTF8
         baData = encoder.GetBytes(sData)
-        stream.Write(baData, 0, baData.Length)
-        stream.Close()
+        Try
+            stream.Write(baData, 0, baData.Length)
+        Finally
+            stream.Close()
+        End Try
+        Return True
 
     End Function
 
@@ -99,31 +108,32 @@ Public Class File
         Dim baData() As Byte
         'Create a file stream to read the file
         Dim stream As New FileStream(sFilePath, FileMode.Open, FileAccess.Read)
-
-        'Create a fileinfo object to get the size of the file
-        Dim fileinfo As New FileInfo(sFilePath)
-        'Resize the Array
-        ReDim baData(CInt(fileinfo.Length - 1))
-        'Read the file data
-        Dim iresult As Long = stream.Read(baData, 0, CInt(fileinfo.Length))
-        'CLose the stream
-        stream.Close()
+        Try
+            'Create a fileinfo object to get the size of the file
+            Dim fileinfo As New FileInfo(sFilePath)
+            'Resize the Array
+            ReDim baData(CInt(fileinfo.Length - 1))
+            'Read the file data
+            Dim iresult As Long = stream.Read(baData, 0, CInt(fileinfo.Length))
+        Finally
+            'CLose the stream
+            stream.Close()
+        End Try
 
         'Get the encoding
         Dim EncodingType As Encoding = GetEncodingType(baData)
         ' GetEncodingType returns Nothing for fewer than two bytes, including an empty file.
-        ' Encoding.GetString keeps a leading byte order mark, so the returned text starts with
-        ' U+FEFF when the file had one.
+        ' The byte order mark, as long as the encoding's preamble, is not part of the text.
         If EncodingType Is Nothing Then EncodingType = Encoding.ASCII
         'Convert the data to a string
-        Return EncodingType.GetString(baData)
+        Return EncodingType.GetString(baData, EncodingType.GetPreamble.Length, baData.Length - EncodingType.GetPreamble.Length)
 
     End Function
 
     ''' -----------------------------------------------------------------------------
     ''' <summary>
     ''' This trys to deterimine the encoding type of a binary string based on
-    ''' the Byte Order Mark flags. If those aren't present it assumes ASCII
+    ''' the Byte Order Mark flags. If those aren't present it assumes UTF-8 without a mark
     ''' </summary>
     ''' <param name="badata">data to be analyzed as byte array</param>
     ''' <returns>the determined encoding</returns>
@@ -143,7 +153,8 @@ Public Class File
         'WHat this will mean if the byte array starts with the E, BB, BF 
         'then the file is UTF8 If we see FF FE the file is Unicode. If
         'we see FE, FF then the file is BigEndianUnicode, if we don't see
-        'the any of these then we assume that the file is in ASCII
+        'the any of these then we assume that the file is in UTF-8, which
+        'reads ASCII text the same
 
         If badata.Length < 2 Then
             ' Fewer than two bytes returns Nothing rather than ASCII, so callers must handle
@@ -151,19 +162,22 @@ Public Class File
             Exit Function
         End If
 
-        ' Only the two-byte UTF-16 marks and the three-byte UTF-8 mark are tested. A file
-        ' starting FF FE 00 00 matches the FF FE branch.
+        ' The UTF-32 little-endian mark is tested before the UTF-16 one it begins with. The
+        ' UTF-32 big-endian mark is not tested.
         If (badata(0) = &HFE And badata(1) = &HFF) Then
             Return Encoding.BigEndianUnicode
+        ElseIf ((badata.Length >= 4) AndAlso (badata(0) = &HFF And badata(1) = &HFE And badata(2) = 0 And badata(3) = 0)) Then
+            Return Encoding.UTF32
         ElseIf (badata(0) = &HFF And badata(1) = &HFE) Then
             Return Encoding.Unicode
         ElseIf ((badata.Length >= 3) AndAlso (badata(0) = &HEF And badata(1) = &HBB And badata(2) = &HBF)) Then
             ' AndAlso checks the length before badata(2) is read. For example, the two bytes
-            ' EF BB fall through to ASCII.
+            ' EF BB fall through to UTF-8 without a mark.
             Return Encoding.UTF8
         Else
-            ' Without a recognised mark, bytes above 0x7F decode as '?'.
-            Return Encoding.ASCII
+            ' Without a recognised mark the text is taken as UTF-8 with no mark to skip, as Write
+            ' stores it.
+            Return New UTF8Encoding(False)
         End If
 
 

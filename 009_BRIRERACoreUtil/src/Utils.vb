@@ -19,15 +19,16 @@ Public Module Utils
     End Function
 
     ''' <summary>
-    ''' Each pass removes one character. A match is counted only at the last position, so only a
-    ''' single-character sPartialStringToTrimOut is trimmed here. For example, "x--" with "-"
-    ''' gives "x".
+    ''' Each pass removes one trailing occurrence of sPartialStringToTrimOut. For example, "x--"
+    ''' with "-" gives "x", and "xabab" with "ab" gives "x". An empty sPartialStringToTrimOut
+    ''' counts as one character, so the whole string is removed.
     ''' </summary>
     Public Function RTrimStr(ByRef sOverallStringToSearch As String, ByRef sPartialStringToTrimOut As String) As String
 
         'Purpose : Trim all occurrences of sPartialStringToTrimOut found on the right - hand side of the string
 
         Dim iSearchCounter As Integer
+        Dim iTrimLength As Integer = Math.Max(1, Len(sPartialStringToTrimOut))
         ' Nothing and "" both have length 0 and return "".
         If Len(sOverallStringToSearch) = 0 Then
             RTrimStr = ""
@@ -35,9 +36,10 @@ Public Module Utils
 
             RTrimStr = sOverallStringToSearch
             Do
-                iSearchCounter = InStr(Len(RTrimStr), RTrimStr, sPartialStringToTrimOut)
-                If iSearchCounter = Len(RTrimStr) Then
-                    RTrimStr = Microsoft.VisualBasic.Left(RTrimStr, Len(RTrimStr) - 1)
+                ' The search starts where a trailing occurrence would begin.
+                iSearchCounter = InStr(Math.Max(1, Len(RTrimStr) - iTrimLength + 1), RTrimStr, sPartialStringToTrimOut)
+                If iSearchCounter > 0 And iSearchCounter = Len(RTrimStr) - iTrimLength + 1 Then
+                    RTrimStr = Microsoft.VisualBasic.Left(RTrimStr, Len(RTrimStr) - iTrimLength)
                 End If
 
             Loop Until iSearchCounter <> Len(RTrimStr) + 1 OrElse Len(RTrimStr) = 0
@@ -47,8 +49,8 @@ Public Module Utils
     End Function
 
     ''' <summary>
-    ''' Each pass drops exactly one leading character, not Len(sPartialStringToTrimOut)
-    ''' characters. For example, "--x" with "-" gives "x".
+    ''' Each pass drops one leading occurrence of sPartialStringToTrimOut. For example, "--x" with
+    ''' "-" gives "x", and "ababx" with "ab" gives "x".
     ''' </summary>
     Public Function LTrimStr(ByRef sOverallStringToSearch As String, ByRef sPartialStringToTrimOut As String) As String
 
@@ -63,7 +65,7 @@ Public Module Utils
                 ' removed.
                 iSearchCounter = InStr(1, LTrimStr, sPartialStringToTrimOut)
                 If iSearchCounter = 1 Then
-                    LTrimStr = Microsoft.VisualBasic.Right(LTrimStr, Len(LTrimStr) - 1)
+                    LTrimStr = Microsoft.VisualBasic.Right(LTrimStr, Len(LTrimStr) - Math.Max(1, Len(sPartialStringToTrimOut)))
                 End If
             Loop Until iSearchCounter <> 1
         End If
