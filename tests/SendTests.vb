@@ -88,7 +88,11 @@ Public Class SendTests
 
         ' A call that fails after the send has returned is published when it completes.
         Using oTrace As New TraceCapture
-            Threading.Tasks.Task.Run(Sub() Call New Sender().ProcessMsgAsync(Request("http://127.0.0.1:18099/BRIRERASoapXmlDocTransport.asmx", "SOAP"))).Wait()
+            ' The send takes a context for its pool thread; it is removed so no other test finds it.
+            Threading.Tasks.Task.Run(Sub()
+                                         Call New Sender().ProcessMsgAsync(Request("http://127.0.0.1:18099/BRIRERASoapXmlDocTransport.asmx", "SOAP"))
+                                         ContextManager.getContextManager().RemoveContext(Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+                                     End Sub).Wait()
             Dim dtEnd As Date = Now.AddSeconds(20)
             Do Until oTrace.Text.ToString.Contains("Exception published: System.Net.WebException") OrElse Now > dtEnd
                 Threading.Thread.Sleep(100)
