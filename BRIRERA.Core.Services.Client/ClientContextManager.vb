@@ -122,7 +122,6 @@ Public Class ClientContextManager
     Public Overrides Function GetContext(ByRef sMessageID As String) As BaseContext
         'I really don't want to use the threadID as the key...
         '  But it's better than nothing.
-        Const sFunctionName As String = "GetContext"
         ' Keyed by thread ID, not by sMessageID; the message ID is only copied into the
         ' context.
         Dim oContext As ClientContext = CType(GetExistingContext(System.Threading.Thread.CurrentThread.ManagedThreadId.ToString), ClientContext)

@@ -16,14 +16,10 @@ Public Class CustomSectionHandler
     ''' </summary>
     Private xs As XmlSerializer = New XmlSerializer(GetType(CustomConfigurationData))
 
-    Function Create(ByVal parent As Object, ByVal hmm As Object, ByVal configSection As XmlNode) As Object Implements Microsoft.ApplicationBlocks.ConfigurationManagement.IConfigurationSectionHandler.Create
-        Dim rObj As Object = Nothing
-
+    Function Create(ByVal parent As Object, ByVal configContext As Object, ByVal configSection As XmlNode) As Object Implements Microsoft.ApplicationBlocks.ConfigurationManagement.IConfigurationSectionHandler.Create
         ' The whole section element, including its own tag, is deserialized. Its root name must
         ' therefore match what XmlSerializer expects for CustomConfigurationData.
-        rObj = xs.Deserialize(New StringReader(configSection.OuterXml))
-
-        Return CType(rObj, CustomConfigurationData)
+        Return xs.Deserialize(New StringReader(configSection.OuterXml))
     End Function
 
     Function Serialize(ByVal value As Object) As System.Xml.XmlNode Implements Microsoft.ApplicationBlocks.ConfigurationManagement.IConfigurationSectionHandlerWriter.Serialize

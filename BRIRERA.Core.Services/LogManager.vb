@@ -100,7 +100,7 @@ Public Class LogManager
         ' Frame 0 is this method, 1 is Log, 2 is BaseContext.Log and 3 is the Logger helper, so 4
         ' is the code that called Logger. Calling Log by another route shifts the frame.
         Dim sf As New System.Diagnostics.StackFrame(4, True)
-        sSourceCodeMethodDetails = sf.GetMethod.DeclaringType.Namespace & "." & sf.GetMethod.DeclaringType.Name & "::" & sf.GetMethod.Name.ToString
+        sSourceCodeMethodDetails = sf.GetMethod.DeclaringType.Namespace & "." & sf.GetMethod.DeclaringType.Name & "::" & sf.GetMethod.Name
         sSourceCodeLocationDetails = sf.GetFileLineNumber & " - Column number: " & sf.GetFileColumnNumber & " - File Name" & sf.GetFileName
 
     End Sub

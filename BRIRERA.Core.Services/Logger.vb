@@ -74,13 +74,11 @@ Public Class Logger
 
                 While nTrace < st.FrameCount
 
-                    Dim sf As New StackFrame
-
-                    sf = st.GetFrame(nTrace)
+                    Dim sf As StackFrame = st.GetFrame(nTrace)
                     If bVerbose Then
-                        sbStack.Append(String.Format("Method: {0} Line Number: {1}", sf.GetMethod.DeclaringType.Namespace & "." & sf.GetMethod.DeclaringType.Name & "::" & sf.GetMethod.Name.ToString, sf.GetFileLineNumber))
+                        sbStack.Append(String.Format("Method: {0} Line Number: {1}", sf.GetMethod.DeclaringType.Namespace & "." & sf.GetMethod.DeclaringType.Name & "::" & sf.GetMethod.Name, sf.GetFileLineNumber))
                     Else
-                        sbStack.Append(sf.GetMethod.DeclaringType.Namespace & "." & sf.GetMethod.DeclaringType.Name & "::" & sf.GetMethod.Name.ToString)
+                        sbStack.Append(sf.GetMethod.DeclaringType.Namespace & "." & sf.GetMethod.DeclaringType.Name & "::" & sf.GetMethod.Name)
                     End If
                     sbStack.Append(vbCrLf)
                     nTrace = nTrace + 1

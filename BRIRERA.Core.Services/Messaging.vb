@@ -37,15 +37,13 @@ Public Class Messaging
             ' a new instance of the class MessageQueue is created ... 
             mqQ = New System.Messaging.MessageQueue(sQPath)
 
-            Dim objTimeOutDefined As New TimeSpan(0, 0, 0, 0, 1000) ' 1,0 sec timeout ... 
-
             Dim message As System.Messaging.Message
 
-            Dim lFormatter As XmlMessageFormatter
+            Dim oFormatter As XmlMessageFormatter
             Try
-                lFormatter = mqQ.Formatter
+                oFormatter = mqQ.Formatter
                 ' Lets Body deserialize as a string. Receive removes the message from the queue.
-                lFormatter.TargetTypeNames = New String() {"System.String,mscorlib"}
+                oFormatter.TargetTypeNames = New String() {"System.String,mscorlib"}
 
                 ' Receive with no timeout waits until a message arrives.
                 message = mqQ.Receive()
@@ -103,12 +101,10 @@ Public Class Messaging
                 ' Waits up to 1 second and leaves the message on the queue; a timeout raises
                 ' MessageQueueException, so an empty queue returns an empty string.
                 message = mqQ.Peek(objTimeOutDefined)
-                Dim lBodystream As New System.IO.MemoryStream()
-                lBodystream = message.BodyStream
-                Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
+                Dim oBodyStream As System.IO.MemoryStream = message.BodyStream
                 ' The raw body bytes are decoded as UTF-8, so any XML a formatter wrapped around
                 ' the text is returned as well.
-                sMsg = System.Text.Encoding.UTF8.GetString(lBodystream.ToArray())
+                sMsg = System.Text.Encoding.UTF8.GetString(oBodyStream.ToArray())
                 Return sMsg
 
             Catch ex As MessageQueueException
