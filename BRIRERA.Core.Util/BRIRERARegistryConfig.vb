@@ -57,15 +57,12 @@ Public Class BRIRERARegistryConfig
         Using oKey As RegistryKey = Registry.LocalMachine.OpenSubKey(Path, True)
             Select Case EntryType
                 Case eRegType.eDWord
-                    iData = 0
                     iData = CInt(Value)
                     oKey.SetValue(Entry, iData)
                 Case eRegType.eString, eRegType.eStringExpand
-                    sData = ""
                     sData = CStr(Value)
                     oKey.SetValue(Entry, sData)
                 Case eRegType.eBoolean
-                    iData = 0
                     If Value = False Then iData = 0 Else iData = 1
                     oKey.SetValue(Entry, iData)
             End Select

@@ -114,7 +114,7 @@ Public Class File
             'Resize the Array
             ReDim baData(CInt(fileinfo.Length - 1))
             'Read the file data
-            Dim iresult As Long = stream.Read(baData, 0, CInt(fileinfo.Length))
+            stream.Read(baData, 0, CInt(fileinfo.Length))
         Finally
             'CLose the stream
             stream.Close()
