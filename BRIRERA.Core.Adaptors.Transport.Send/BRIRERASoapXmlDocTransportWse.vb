@@ -31,7 +31,7 @@ Public Class BRIRERASoapXmlDocTransportWse
         MyBase.New()
         If sURL = "" Then
             '
-            Dim sURLKey As String = CType(System.Configuration.ConfigurationManager.AppSettings.Item("BRIRERASoapXmlDocumentUrlkey"), String)
+            Dim sURLKey As String = System.Configuration.ConfigurationManager.AppSettings.Item("BRIRERASoapXmlDocumentUrlkey")
             '
             If Not sURLKey Is Nothing Then
                 Me.Url = sURLKey

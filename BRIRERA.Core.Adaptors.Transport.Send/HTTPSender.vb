@@ -16,7 +16,7 @@ Public Class HTTPSender
     End Sub
 
     Public Overrides Sub ProcessMsgAsync(ByVal oEnv As BRIRERA.Core.Interfaces.Envelope.IEnvelope)
-        Dim oHTTP As New BRIRERA.Core.HTTPClient.XMLHttpRequest()
+        Dim oHTTP As BRIRERA.Core.HTTPClient.XMLHttpRequest
         MyBase.ProcessMsgAsync(oEnv)
         Try
             oHTTP = New BRIRERA.Core.HTTPClient.XMLHttpRequest()
