@@ -106,8 +106,6 @@ Public Class InlineDocument
 
     Public Function SetDocument(ByVal oXMLNode As System.Xml.XmlNode, Optional ByVal bCopyDocument As Boolean = False) As Long Implements Interfaces.Envelope.IInlineDocument.SetDocument
 
-        Dim oXMLEnvelope As New XMLSchemaClasses.BRIRERAEnvelope.Envelope
-
         Dim sXMLString As String
 
         ' Going through OuterXml gives a separate document, detached from the node's owner.

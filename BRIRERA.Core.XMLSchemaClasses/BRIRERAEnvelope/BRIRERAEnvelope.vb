@@ -530,17 +530,15 @@ Namespace BRIRERAEnvelope
         ''' </summary>
         Public Overridable Sub FromStream(ByVal oStream As System.IO.Stream) Implements IEnvelopeProvider.FromStream
             Dim bytes(oStream.Length - oStream.Position - 1) As Byte
-            Dim mystring As String
+            Dim sXML As String
             Dim iRead, iCount As Integer
             Do
                 iCount = oStream.Read(bytes, iRead, bytes.Length - iRead)
                 iRead += iCount
             Loop While iCount > 0 AndAlso iRead < bytes.Length
-            Dim enc As System.Text.Encoding
-            enc = System.Text.Encoding.UTF8
-            mystring = System.Text.Encoding.UTF8.GetString(bytes)
+            sXML = System.Text.Encoding.UTF8.GetString(bytes)
 
-            Me.FromXML(mystring)
+            Me.FromXML(sXML)
         End Sub
 
         Public Overridable Sub FromXMLDocument(ByVal oXML As System.Xml.XmlDocument) Implements BRIRERA.Core.Interfaces.Envelope.IEnvelopeProvider.FromXMLDocument

@@ -394,7 +394,6 @@ Namespace BRIRERAEnvelope
             '' this returns the parent node for the associated XmlDocument
             Dim nodeList As XmlNodeList = oDoc.SelectNodes("/brirera:BRIRERAEnvelope/brirera:body/brirera:documentBody/node()", xmlNS)
             Dim node As XmlNode
-            Dim lNumDocs As Long = 0
 
             ' node() matches every child node of documentBody, not only elements. Each match
             ' becomes one body document and raises m_lNumDocs by one. If FromXML is called on an
@@ -404,7 +403,6 @@ Namespace BRIRERAEnvelope
                 '' we can deserialise it into an Inline documemnt and get the correct name and namespace
                 '' associated with it. 
                 Me.AddDocument(New InlineDocument(node, False), False)
-                lNumDocs += 1
 
 
             Next
@@ -490,7 +488,6 @@ Namespace BRIRERAEnvelope
         ''' <param name="oXmlDocument">The XML document to add</param>
         ''' <returns>Document index for the added document, or -1 is there was an error</returns>
         Public Function AddDocumentInternal(ByVal oXmlDocument As XmlDocument, Optional ByVal lDocumentIndex As Long = -1, Optional ByVal bCopyDocument As Boolean = False) As Long
-            Dim lReturnIndex As Long
             Dim oXmlDocumentToAdd As System.Xml.XmlDocument
             Dim node As System.Xml.XmlNode
             ' The string round trip gives the envelope its own XmlDocument. Later edits to the
@@ -994,8 +991,7 @@ Namespace BRIRERAEnvelope
 
             Dim oEnvResponse As Envelope
             'Create a copy of the source envelope
-            Dim oNewEnv As New BRIRERAEnvelopeProvider
-            oNewEnv = CType(Me.Clone, BRIRERAEnvelopeProvider)
+            Dim oNewEnv As BRIRERAEnvelopeProvider = CType(Me.Clone, BRIRERAEnvelopeProvider)
 
             ' The clone must already have a delivery message, because only its sent time is set
             ' here.

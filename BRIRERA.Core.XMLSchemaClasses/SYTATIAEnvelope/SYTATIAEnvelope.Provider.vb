@@ -277,13 +277,13 @@ Namespace SYTATIAEnvelope
 
         Overrides Function GetDocument(ByVal sDocumentName As String, ByVal lIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As BRIRERA.Core.Interfaces.Envelope.IInlineDocument
             Dim oDocOut As System.Xml.XmlElement
-            oDocOut = Me.GetDocumentInternal(CStr(sDocumentName), True, lIndex, -1)
+            oDocOut = Me.GetDocumentInternal(sDocumentName, True, lIndex, -1)
             Return New InlineDocument(oDocOut, bCopyDocument)
         End Function
 
         Overrides Function GetDocument(ByVal sDocumentName As String, ByVal lIndex As Long, ByVal lReturnedDocIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As BRIRERA.Core.Interfaces.Envelope.IInlineDocument
             Dim oDocOut As System.Xml.XmlElement
-            oDocOut = Me.GetDocumentInternal(CStr(sDocumentName), True, lIndex, lReturnedDocIndex)
+            oDocOut = Me.GetDocumentInternal(sDocumentName, True, lIndex, lReturnedDocIndex)
             Return New InlineDocument(oDocOut, bCopyDocument)
         End Function
 
@@ -328,17 +328,13 @@ Namespace SYTATIAEnvelope
 
         ' Internally Used Method - adds to the end
         Function AddDocumentInternal(ByVal oXmlDocument As XmlDocument, Optional ByVal bCopyDocument As Boolean = False) As Long
-            Dim oMainXMLDoc As XmlDocument
             Dim oDocFrag As XmlDocumentFragment
             Dim msg_counter As Long
             Dim nodeDE As XmlNode
-            Dim nodeMainDE As XmlNode
             Dim node_list As XmlNodeList
 
-            oMainXMLDoc = New XmlDocument
             oDocFrag = docEnvelope.CreateDocumentFragment
 
-            nodeMainDE = Me.docEnvelope.DocumentElement
             node_list = oXmlDocument.SelectNodes("/*")
 
             ' Add the body node name
@@ -367,22 +363,19 @@ Namespace SYTATIAEnvelope
             Me.header.manifest.document(Me.lNumDocs - 1).name = nodeDE.Name
 
             ' Zero-based index of the new document: the third document added returns 2.
-            Return Me.lNumDocs - CLng(1)  'Zero based
+            Return Me.lNumDocs - 1  'Zero based
         End Function
 
         ' Internally Used Method - adds at the index position
         Function AddDocumentInternal(ByVal oXmlDocument As XmlDocument, ByVal lDocumentIndex As Long, Optional ByVal bCopyDocument As Boolean = False) As Long
-            Dim oMainXMLDoc As XmlDocument
             Dim oDocFrag As XmlDocumentFragment
             Dim msg_counter As Long
             Dim nodeDE As XmlNode
             Dim node_list As XmlNodeList
 
             Dim nodeExistingDE As XmlNode
-            Dim node As XmlNode
 
 
-            oMainXMLDoc = New XmlDocument
             oDocFrag = docEnvelope.CreateDocumentFragment
 
             node_list = oXmlDocument.SelectNodes("/*")
@@ -445,11 +438,9 @@ Namespace SYTATIAEnvelope
         ' Returns the document as a string.
         '--------------------------------------------------------------------
         Function GetDocumentInternal(ByVal lIndex As Long) As String
-            Dim oElement As Xml.XmlElement
-
             If 0 <= lIndex AndAlso lIndex < lNumDocs Then
                 ' An index out of range gives an empty string, on which DeSerialize below throws.
-                Return elBody.ChildNodes(lIndex).OuterXml.ToString
+                Return elBody.ChildNodes(lIndex).OuterXml
             End If
             Return ""
         End Function
@@ -555,9 +546,6 @@ Namespace SYTATIAEnvelope
             ' strips it again when reading.
             docEnvelope.DocumentElement.Attributes.Append(oAttrib)
 
-            Dim strXMLResult As String
-            Dim myStream As System.IO.StringWriter = New System.IO.StringWriter
-
             Dim oTextWriter As XmlTextWriter
             Dim memStream As New MemoryStream
             ' With no encoding given, the writer writes UTF-8 without a byte order mark, so the
@@ -565,9 +553,6 @@ Namespace SYTATIAEnvelope
             oTextWriter = New XmlTextWriter(memStream, Nothing)  'No encoding given so as not to add whitespace
 
             docEnvelope.Save(oTextWriter)
-
-            ' Determine the current encoding used in this XmlDocument.
-            Dim oEncoding As Text.Encoding = Text.Encoding.UTF8
 
             ' Decodes as UTF-8 to match the writer's default output.
             Dim result As String = Text.Encoding.UTF8.GetString(memStream.ToArray())
@@ -595,11 +580,10 @@ Namespace SYTATIAEnvelope
             '-------------------------
 
             Dim strHeader As String
-            Dim nodeHeader As XmlNode
             Dim nodeDoc As XmlElement
 
-            Dim strTmp As String
-            Dim strTmp2 As String
+            Dim strCleanXML As String
+            Dim strXmlnsDeclaration As String
             Dim docInput As XmlDocument
 
             ' In VB, Nothing compares equal to "", so a null input also throws here.
@@ -608,29 +592,29 @@ Namespace SYTATIAEnvelope
             End If
 
             ' Clean things up from Line Feeds and Tabs
-            strTmp = Replace(sXML, vbCrLf, "") ' Carriage return / Line feed
-            strTmp = Replace(strTmp, Chr(9), "") ' Tabs
+            strCleanXML = Replace(sXML, vbCrLf, "") ' Carriage return / Line feed
+            strCleanXML = Replace(strCleanXML, vbTab, "") ' Tabs
 
             docInput = New XmlDocument
             docInput.XmlResolver = Nothing
             docInput.PreserveWhitespace = False
-            docInput.LoadXml(strTmp)
+            docInput.LoadXml(strCleanXML)
 
-            strTmp = docInput.OuterXml
+            strCleanXML = docInput.OuterXml
 
 
             ' Removes the root's default namespace declaration as text, ignoring case, wherever it
             ' repeats, so the document loads with no namespace and the unprefixed XPath below
             ' matches. Example: xmlns="urn:schemas-biztalk-org:biztalk:biztalk_1" is cut from the
             ' root.
-            strTmp2 = "xmlns=" & Chr(34) & docInput.DocumentElement.NamespaceURI & Chr(34)
-            strTmp = Replace(strTmp, strTmp2, "", 1, -1, CompareMethod.Text)
+            strXmlnsDeclaration = "xmlns=" & ControlChars.Quote & docInput.DocumentElement.NamespaceURI & ControlChars.Quote
+            strCleanXML = Replace(strCleanXML, strXmlnsDeclaration, "", 1, -1, CompareMethod.Text)
 
 
-            strTmp2 = "xmlns=" & Chr(34) & Chr(34)
+            strXmlnsDeclaration = "xmlns=" & ControlChars.Quote & ControlChars.Quote
             ' Also removes xmlns="" declarations, which OuterXml writes on children that reset to
             ' no namespace and which the step above leaves in place.
-            strTmp = Replace(strTmp, strTmp2, "", 1, -1, CompareMethod.Text)
+            strCleanXML = Replace(strCleanXML, strXmlnsDeclaration, "", 1, -1, CompareMethod.Text)
 
 
             ' Initialize the XML Document from the input
@@ -638,7 +622,7 @@ Namespace SYTATIAEnvelope
             docEnvelope.XmlResolver = Nothing
             ' Loads into the existing docEnvelope, replacing what it held. elBiztalk_1 from the
             ' constructor stays detached until AddHeaderToEnvelope repoints it.
-            docEnvelope.LoadXml(strTmp)
+            docEnvelope.LoadXml(strCleanXML)
 
             nodeDoc = CType(docEnvelope.DocumentElement, XmlElement)
 
@@ -685,13 +669,11 @@ Namespace SYTATIAEnvelope
         '-----------------------------------------------------------------
         Overrides Function Serialize(ByVal oObjectToSerialize As Object) As String
             Dim oXMLSer As XmlSerializer
-            Dim memStream As MemoryStream
             Dim strXMLResult As String
 
             Dim myStream As System.IO.StringWriter = New System.IO.StringWriter
 
             oXMLSer = New XmlSerializer(oObjectToSerialize.GetType)
-            memStream = New MemoryStream
 
             ' Writing to a StringWriter makes the declaration name utf-16. Callers load the result
             ' with LoadXml and keep only the root element, so the declaration does not reach the
@@ -783,10 +765,7 @@ Namespace SYTATIAEnvelope
         '******************************************************
         Protected Function AddHeaderToEnvelope()
             Dim fragment_counter As Long
-            Dim nodeMain As XmlNode
-            Dim node As XmlNode
             Dim nodeDE As XmlNode
-            Dim oDocFrag As XmlDocumentFragment
             Dim sHeader As String
             Dim oDoc As XmlDocument
             Dim node_list As XmlNodeList
@@ -814,7 +793,6 @@ Namespace SYTATIAEnvelope
             oDoc.LoadXml(sHeader)
 
             node_list = oDoc.SelectNodes("/*")
-            oDocFrag = Me.docEnvelope.CreateDocumentFragment
 
 
             For fragment_counter = 1 To node_list.Count
@@ -1114,7 +1092,7 @@ Namespace SYTATIAEnvelope
         Protected Function GetDocumentInternal(ByVal sDocumentName As String, Optional ByVal lDocIndex As Long = 0) As String
 
             ' Throws when no document matches, since the lookup then returns Nothing.
-            Return GetDocumentInternal(sDocumentName, True, lDocIndex).OuterXml.ToString()
+            Return GetDocumentInternal(sDocumentName, True, lDocIndex).OuterXml
 
         End Function
 
@@ -1345,10 +1323,8 @@ Namespace SYTATIAEnvelope
 
         Public Overrides Function CreateResponse() As BRIRERA.Core.Interfaces.Envelope.IEnvelope
             Dim responseEnv As BRIRERA.Core.XMLSchemaClasses.BRIRERAEnvelope.Envelope
-            Dim oEnv As SYTATIAEnvelope = New SYTATIAEnvelope
-
             'We need to copy the envelope first
-            oEnv = CType(Me.Clone, SYTATIAEnvelope)
+            Dim oEnv As SYTATIAEnvelope = CType(Me.Clone, SYTATIAEnvelope)
 
             'Configure for response
             oEnv.header.delivery.message.sent = BRIRERA.Core.Util.Timer.NowAsString()
@@ -1364,7 +1340,7 @@ Namespace SYTATIAEnvelope
             'Create outter envelope
             responseEnv = New BRIRERA.Core.XMLSchemaClasses.BRIRERAEnvelope.Envelope()
             responseEnv.SetInternalEnvelope(oEnv)
-            responseEnv.DefaultEnvelopeType = Me.m_csEnvelopeName
+            responseEnv.DefaultEnvelopeType = m_csEnvelopeName
 
             Return responseEnv
         End Function
